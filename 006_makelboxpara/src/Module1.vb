@@ -1,0 +1,184 @@
+Partial Module Module1
+
+    Public Const LAYOUT_EXTENSION = ".smd"
+
+    Public Const G_BXP_Ver As String = "2.200812251720"
+
+    Const ForReading = 1, ForWriting = 2, ForAppending = 8
+    Const C_Unicode = -1
+
+    Dim AN_PageNo,
+    AN_KomaID,
+    AN_BoxID,
+    AN_Text,
+    AN_Gazou,
+    AN_FigType,
+    AN_FigShape,
+    AN_FigID,
+    AN_FigName,
+    AN_LineID,
+    AN_LineColorID,
+    AN_LineColorShade,
+    AN_LineThick,
+    AN_PaintColor,
+    AN_PaintColorShade,
+    AN_AroundType,
+    AN_TurnType,
+    AN_Top,
+    AN_Bottom,
+    AN_Left,
+    AN_Right,
+    AN_Left2,
+    AN_Right2,
+    AN_TopNoRotate,
+    AN_BottomNoRotate,
+    AN_LeftNoRotate,
+    AN_RightNoRotate,
+    AN_Left2NoRotate,
+    AN_Right2NoRotate,
+    AN_AkiOutTop,
+    AN_AkiOutBottom,
+    AN_AkiOutLeft,
+    AN_AkiOutRight,
+    AN_FigRotate,
+    AN_IsNotPrint,
+    AN_IsBackBody,
+    AN_TopLeftR,
+    AN_TopRightR,
+    AN_BottomRightR,
+    AN_BottomLeftR,
+    AN_ArrowType,
+    AN_FontName,
+    AN_CompDir,
+    AN_SizeH,
+    AN_SizeW,
+    AN_LineVal,
+    AN_TopMargin,
+    AN_BottomMargin,
+    AN_LeftMargin,
+    AN_RightMargin,
+    AN_DanNum,
+    AN_DanVal,
+    AN_IsDanKeisen,
+    AN_KumiMode,
+    AN_IsTextOverflow,
+    AN_Jikan,
+    AN_MojiSlant,
+    AN_MojiColor,
+    AN_MojiColorShade,
+    AN_DanKeisen,
+    AN_MojiDecorate,
+    AN_OffsetW,
+    AN_OffsetH,
+    AN_RateW,
+    AN_RateH,
+    AN_Rotate,
+    AN_RotateImage,
+    AN_FitW,
+    AN_FitH,
+    AN_FlipH,
+    AN_FlipV,
+    AN_ImportImageFilePath,
+    AN_SameRateFit As Object
+
+    Const KomaID = 0
+    Const KomaX0 = 1
+    Const KomaY0 = 2
+    Const KomaW = 3
+    Const KomaH = 4
+    Const KomaP = 5
+    Const KomaPDir = 6
+
+    ''' <summary>
+    ''' Highest Koma field index, equal to KomaPDir. A new field needs this raised so the area array
+    ''' gets a row for it.
+    ''' </summary>
+    Const KomaFld = 6
+
+    ''' <summary>
+    ''' Visual Basic bounds are inclusive upper bounds, so this holds 7 rows (0 to 6), one per Koma
+    ''' constant, each with two slots (0 and 1).
+    ''' </summary>
+    Dim G_KomaAreaArray(KomaFld, 1)
+    Dim G_FigureArray(C_Item_suu, 1)
+    Dim G_LastFigure(C_Item_suu, 1)
+
+    Dim G_GridKoma,
+        G_InvalidKoma,
+        G_fso,
+        G_Modify,
+        G_visible,
+        G_alert,
+        G_overwrite,
+        G_keep_open,
+        G_doc_close,
+        G_stay_b2,
+        G_in_b2_file,
+        G_out_param,
+        G_CreateS_file,
+        G_section,
+        G_log_file,
+        G_return_value_file,
+        G_unit,
+        G_ExeFolder,
+        G_BoxTextWork,
+        G_ExeGetB2Ver,
+        G_B2DocVer,
+        G_B2ExeVer,
+        G_work_folder As Object
+
+    Dim G_CS_DirectType,
+        G_CS_StartPosX,
+        G_CS_StartPosY,
+        G_CS_SpaceW,
+        G_CS_SpaceH,
+        G_CS_MaxLineID,
+        G_CS_BaseNo,
+        G_BaseFolder As Object
+
+    Dim G_appMCB2,
+    G_B2Doc,
+    G_PageH,
+    G_PageW,
+    G_Pages_suu,
+    G_Toji,
+    G_Origin,
+    G_CompDir,
+    G_FontName,
+    G_HanduraH,
+    G_HanduraW,
+    G_HanduraX,
+    G_HanduraY,
+    G_HanduraXe,
+    G_HanduraYe,
+    G_UnitBunbo As Object
+
+    ''' <summary>
+    ''' Starts as an empty string, while the other Object fields start as Nothing.
+    ''' </summary>
+    Dim G_OutSection As Object = ""
+    ''' <summary>
+    ''' Each label starts with its own index, e.g. code 2 gives "2画像". A code outside 0 to 3 throws
+    ''' IndexOutOfRangeException.
+    ''' </summary>
+    Dim V_FigType() As String = { _
+        "0", "1テキスト", "2画像", "3図形"}
+
+    Dim V_FigShape() As String = { _
+        "0グループ", "1直線", "2矩形", "3楕円", "4曲線"}
+
+    Dim V_AroundType() As String = { _
+        "なし", "四角", "上下", "外周"}
+
+    Dim V_TurnType() As String = { _
+        "両側", "左側", "右側"}
+
+    ''' <summary>
+    ''' Column indices 0 to 3 of a file record.
+    ''' </summary>
+    Const C_FileName = 0
+    Const C_CreatedDate = 1
+    Const C_FileSize = 2
+    Const C_Ver = 3
+
+End Module
