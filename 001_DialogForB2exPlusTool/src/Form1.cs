@@ -22,6 +22,8 @@ namespace DialogForB2exPlusTool
             this.Load += Form1Loaded;
             this.KeyUp += Form1_KeyUp;
             this.FormClosed += Form1Closed;
+            // Mono's Application.Exit raises FormClosing but not FormClosed.
+            this.FormClosing += (sender, e) => Form1Closed(sender, null);
 
             InitializeComponent();
         }
@@ -150,9 +152,7 @@ namespace DialogForB2exPlusTool
             using (var sr = new StreamReader(G_B2SectionListFilePath, System.Text.Encoding.GetEncoding(932)))
             {
                 // Every line of the script's output becomes one item after "全て".
-                var TempList = sr.ReadLine();
-                CBSection.Items.Add(TempList);
-                
+                string TempList;
                 while (!sr.EndOfStream)
                 {
                     TempList = sr.ReadLine();

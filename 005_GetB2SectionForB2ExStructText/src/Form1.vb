@@ -144,10 +144,7 @@ Public Class Form1
         Using r As System.IO.StreamReader = New System.IO.StreamReader(G_B2SectionListFilePath,
                System.Text.Encoding.GetEncoding(932))
 
-            Dim tmpStr As String = r.ReadLine
             ' Items are "全て" followed by each line of the list file in order.
-            CBSection.Items.Add(tmpStr)
-
             While Not r.EndOfStream
                 CBSection.Items.Add(r.ReadLine)
             End While
@@ -218,7 +215,8 @@ Public Class Form1
         Application.Exit()
     End Sub
 
-    Private Sub Form1Closed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles MyBase.FormClosed
+    ' Mono's Application.Exit raises FormClosing but not FormClosed.
+    Private Sub Form1Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.FormClosed, MyBase.FormClosing
         '終了コード返却
         Environment.ExitCode = CInt(G_ExitCode)
     End Sub
