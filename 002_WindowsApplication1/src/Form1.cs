@@ -23,7 +23,7 @@ namespace WindowsApplication1
 
         public Form1()
         {
-            this.Load += this.FormLoad;
+            this.Shown += this.FormLoad;
             this.FormClosing += this.Form1_FormClosing;
             this.InitializeComponent();
         }
@@ -85,7 +85,7 @@ namespace WindowsApplication1
             }
         }
 
-        // Form起動時処理
+        // Form起動時処理 (Shown: the window is on screen before the loop starts)
         private void FormLoad(object sender, EventArgs e)
         {
             string[] args = System.Environment.GetCommandLineArgs();
@@ -102,8 +102,8 @@ namespace WindowsApplication1
             string logfile = args[1];
             this.Text = args[4];
 
-            // This loop never returns, so Load never finishes; DoEvents below is what keeps the
-            // window painting and responding.
+            // This runs once the window is shown and never returns; DoEvents below is what keeps
+            // the window painting and responding.
             while (true)
             {
                 // A new FileSystemObject is created on every pass just to test for the file; the

@@ -106,7 +106,7 @@ Partial Module Module1
 		Dim FullPath As String = System.IO.Path.GetFullPath(System.Reflection.Assembly.GetExecutingAssembly().Location)
 		Dim FileName As String = System.IO.Path.GetFileName(System.Reflection.Assembly.GetExecutingAssembly().Location)
 		G_ExeFolder = Replace(FullPath, FileName, "")
-		G_ExeGetB2Ver = Get_Soldetro_Path() & "Tools\Shared Files\OpenSaveSMD.exe"
+		G_ExeGetB2Ver = Get_Morisawa_Path() & "Tools\Shared Files\OpenSaveSMD.exe"
 
 		G_work_folder = Replace(G_ExeFolder, "\sys\ext_exe", "\usr\work")
 		G_BaseFolder = Replace(G_ExeFolder, "\sys\ext_exe\", "")

@@ -219,7 +219,7 @@ Partial Module Module1
     '**************************************************************
     Sub F_FindInvalidKoma
         Dim L_Koma, L_Ix
-        For L_Ix = 1 To uBound(G_KomaAreaArray(6, 2)) Step 1
+        For L_Ix = 1 To UBound(G_KomaAreaArray, 2) Step 1
             L_Koma = "●" & G_KomaAreaArray(0, 0+L_Ix) & "●"
             ' A negative value in row 3 or 4 marks the panel invalid.
             If G_KomaAreaArray(3, L_Ix) < 0 Or G_KomaAreaArray(4, 0+L_Ix) < 0 Then
@@ -278,4 +278,95 @@ Partial Module Module1
         Next
 
     End Sub
+
+    '**************************************************************
+    '*  関数名　　：F_SaveFigure
+    '*  機能　　　：Figureの属性をG_FigureArrayの列に保存する
+    '*  パラメータ：A_Index : G_FigureArrayの列番号
+    '*  　　　　　：A_Figure : Figureオブジェクト
+    '*  戻り値　　：True
+    '**************************************************************
+    Function F_SaveFigure(ByVal A_Index, ByVal A_Figure)
+        Dim L_Rect
+        With A_Figure
+            ' Codes are kept as the labels that the output compares with, e.g. 2 gives "2画像".
+            G_FigureArray(AN_FigType, A_Index) = V_FigType(.FigType)
+            G_FigureArray(AN_FigShape, A_Index) = V_FigShape(.FigShape)
+            G_FigureArray(AN_AroundType, A_Index) = V_AroundType(.AroundType)
+            G_FigureArray(AN_TurnType, A_Index) = V_TurnType(.TurnType)
+            G_FigureArray(AN_FigID, A_Index) = .FigID
+            G_FigureArray(AN_Gazou, A_Index) = ""
+            If .FigType = 2 Then G_FigureArray(AN_Gazou, A_Index) = G_fso.GetFileName(.ImportImageFilePath)
+            G_FigureArray(AN_ImportImageFilePath, A_Index) = .ImportImageFilePath
+            G_FigureArray(AN_LineID, A_Index) = .LineID
+            G_FigureArray(AN_LineColorID, A_Index) = .LineColorID
+            G_FigureArray(AN_LineColorShade, A_Index) = .LineColorShade
+            G_FigureArray(AN_LineThick, A_Index) = .LineThick
+            G_FigureArray(AN_PaintColor, A_Index) = .PaintColor
+            G_FigureArray(AN_PaintColorShade, A_Index) = .PaintColorShade
+
+            ' The figure gives its corners before rotation; the stored Top to Right2 are those of
+            ' the box around the turned figure.
+            G_FigureArray(AN_TopNoRotate, A_Index) = .Top
+            G_FigureArray(AN_BottomNoRotate, A_Index) = .Bottom
+            G_FigureArray(AN_LeftNoRotate, A_Index) = .Left
+            G_FigureArray(AN_RightNoRotate, A_Index) = .Right
+            G_FigureArray(AN_Left2NoRotate, A_Index) = .Left2
+            G_FigureArray(AN_Right2NoRotate, A_Index) = .Right2
+            G_FigureArray(AN_FigRotate, A_Index) = .FigRotate
+            L_Rect = F_NewRectangle_Rotatated(.Left, .Top, .Right - .Left, .Bottom - .Top, .FigRotate)
+            G_FigureArray(AN_Left, A_Index) = L_Rect(0)
+            G_FigureArray(AN_Top, A_Index) = L_Rect(1)
+            G_FigureArray(AN_Right, A_Index) = L_Rect(0) + L_Rect(2)
+            G_FigureArray(AN_Bottom, A_Index) = L_Rect(1) + L_Rect(3)
+            G_FigureArray(AN_Left2, A_Index) = .Left2 + L_Rect(0) - .Left
+            G_FigureArray(AN_Right2, A_Index) = .Left2 + L_Rect(0) - .Left + L_Rect(2)
+
+            G_FigureArray(AN_AkiOutTop, A_Index) = .AkiOutTop
+            G_FigureArray(AN_AkiOutBottom, A_Index) = .AkiOutBottom
+            G_FigureArray(AN_AkiOutLeft, A_Index) = .AkiOutLeft
+            G_FigureArray(AN_AkiOutRight, A_Index) = .AkiOutRight
+            G_FigureArray(AN_IsNotPrint, A_Index) = CStr(.IsNotPrint)
+            G_FigureArray(AN_IsBackBody, A_Index) = CStr(.IsBackBody)
+            G_FigureArray(AN_TopLeftR, A_Index) = .TopLeftR
+            G_FigureArray(AN_TopRightR, A_Index) = .TopRightR
+            G_FigureArray(AN_BottomRightR, A_Index) = .BottomRightR
+            G_FigureArray(AN_BottomLeftR, A_Index) = .BottomLeftR
+            G_FigureArray(AN_ArrowType, A_Index) = .ArrowType
+
+            G_FigureArray(AN_FontName, A_Index) = .FontName
+            G_FigureArray(AN_CompDir, A_Index) = CStr(.CompDir)
+            G_FigureArray(AN_SizeH, A_Index) = .SizeH
+            G_FigureArray(AN_SizeW, A_Index) = .SizeW
+            G_FigureArray(AN_LineVal, A_Index) = .LineVal
+            G_FigureArray(AN_TopMargin, A_Index) = .TopMargin
+            G_FigureArray(AN_BottomMargin, A_Index) = .BottomMargin
+            G_FigureArray(AN_LeftMargin, A_Index) = .LeftMargin
+            G_FigureArray(AN_RightMargin, A_Index) = .RightMargin
+            G_FigureArray(AN_DanNum, A_Index) = .DanNum
+            G_FigureArray(AN_DanVal, A_Index) = .DanVal
+            G_FigureArray(AN_IsDanKeisen, A_Index) = CStr(.IsDanKeisen)
+            G_FigureArray(AN_KumiMode, A_Index) = .KumiMode
+            G_FigureArray(AN_IsTextOverflow, A_Index) = CStr(.IsTextOverflow)
+            G_FigureArray(AN_Jikan, A_Index) = .Jikan
+            G_FigureArray(AN_MojiSlant, A_Index) = .MojiSlant
+            G_FigureArray(AN_MojiColor, A_Index) = .MojiColor
+            G_FigureArray(AN_MojiColorShade, A_Index) = .MojiColorShade
+            G_FigureArray(AN_DanKeisen, A_Index) = .DanKeisen
+            G_FigureArray(AN_MojiDecorate, A_Index) = .MojiDecorate
+
+            G_FigureArray(AN_OffsetW, A_Index) = .OffsetW
+            G_FigureArray(AN_OffsetH, A_Index) = .OffsetH
+            G_FigureArray(AN_RateW, A_Index) = .RateW
+            G_FigureArray(AN_RateH, A_Index) = .RateH
+            G_FigureArray(AN_Rotate, A_Index) = .Rotate
+            G_FigureArray(AN_RotateImage, A_Index) = .RotateImage
+            G_FigureArray(AN_FitW, A_Index) = CStr(.FitW)
+            G_FigureArray(AN_FitH, A_Index) = CStr(.FitH)
+            G_FigureArray(AN_FlipH, A_Index) = CStr(.FlipH)
+            G_FigureArray(AN_FlipV, A_Index) = CStr(.FlipV)
+            G_FigureArray(AN_SameRateFit, A_Index) = CStr(.SameRateFit)
+        End With
+        F_SaveFigure = True
+    End Function
 End Module

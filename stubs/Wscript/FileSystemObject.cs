@@ -91,7 +91,8 @@ namespace Stubs.ScriptHost
         }
 
         public string Name { get { return info.Name; } }
-        public DateTime DateLastModified { get { return info.LastWriteTime; } }
+        // Whole seconds, as a script's Date holds it.
+        public DateTime DateLastModified { get { var t = info.LastWriteTime; return t.AddTicks(-(t.Ticks % TimeSpan.TicksPerSecond)); } }
         public long Size { get { return info.Length; } }
         public string Type { get { return info.Extension.TrimStart('.').ToUpperInvariant() + " File"; } }
     }
