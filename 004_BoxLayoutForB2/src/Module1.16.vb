@@ -7,10 +7,6 @@ Partial Module Module1
     Private Const CA_BoxHeight_old As Integer = 63
 
     Private G_WorkF As Object
-    Private G_KomaLayTb As Object(,)
-    Private G_BoxLayTb As Object(,)
-    Private G_BoxLayLine As Object()
-    Private G_PageInfoTbl As Object(,)
 
     Public Function F_OutPreSections()
         On Error Resume Next

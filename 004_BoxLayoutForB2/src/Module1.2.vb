@@ -126,7 +126,7 @@ Partial Module Module1
         '--- 初期化 ---
         G_MsgExeObj = Nothing
         G_ProcObj = Nothing
-        G_ExeMsgBox = G_ExeFolder & "hMsgBox.exe "
+        G_ExeMsgBox = G_ExeFolder & "hMsgBox.exe"
 
         Dim DATE_NOW As Date = Date.Now, G_ThisMonth As String
         ' The month is characters 6 and 7 of the date's culture-dependent string form. This holds

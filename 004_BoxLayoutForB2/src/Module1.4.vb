@@ -25,7 +25,7 @@ Partial Module Module1
         ' 地アキ/下アキ), and both names fill the same column.
         Select Case A_ParaKey
             Case "タイプ"
-                G_BoxInfo(CA_BoxType, A_BoxInfoTblNo) = A_ParaData
+                G_BoxInfo(CA_FigType, A_BoxInfoTblNo) = A_ParaData
             Case "BOX名"
                 G_BoxInfo(CA_BoxName, A_BoxInfoTblNo) = A_ParaData
             Case "FigID"
@@ -37,56 +37,56 @@ Partial Module Module1
                     ' Circle and ellipse share one code. Any other value, including an empty one,
                     ' is stored as a rectangle.
                     Case "2", "円", "楕円", "円/楕円", "円／楕円", "円・楕円"
-                        G_BoxInfo(CA_BoxFigKind, A_BoxInfoTblNo) = LC_FIG_CIRCLE '円形BOX(楕円含む)
+                        G_BoxInfo(CA_FigShape, A_BoxInfoTblNo) = LC_FIG_CIRCLE '円形BOX(楕円含む)
                     Case Else
-                        G_BoxInfo(CA_BoxFigKind, A_BoxInfoTblNo) = LC_FIG_RECT '四角BOX(角丸含む)
+                        G_BoxInfo(CA_FigShape, A_BoxInfoTblNo) = LC_FIG_RECT '四角BOX(角丸含む)
                 End Select
             Case "相対位置横"
                 ' Positions, sizes, margins, radii, line feed and column gap go through F_ConvL.
                 ' Densities and scale ratios go through F_ConvP. Every other setting is stored
                 ' exactly as given.
-                G_BoxInfo(CA_BoxX, A_BoxInfoTblNo) = F_ConvL(A_ParaData)
+                G_BoxInfo(CA_BoxOffX, A_BoxInfoTblNo) = F_ConvL(A_ParaData)
             Case "相対位置縦"
-                G_BoxInfo(CA_BoxY, A_BoxInfoTblNo) = F_ConvL(A_ParaData)
+                G_BoxInfo(CA_BoxOffY, A_BoxInfoTblNo) = F_ConvL(A_ParaData)
             Case "幅", "BOX幅"
-                G_BoxInfo(CA_BoxW, A_BoxInfoTblNo) = F_ConvL(A_ParaData)
+                G_BoxInfo(CA_BoxWidth, A_BoxInfoTblNo) = F_ConvL(A_ParaData)
             Case "高さ", "BOX高"
-                G_BoxInfo(CA_BoxH, A_BoxInfoTblNo) = F_ConvL(A_ParaData)
+                G_BoxInfo(CA_BoxHeight, A_BoxInfoTblNo) = F_ConvL(A_ParaData)
             Case "罫線種名"
-                G_BoxInfo(CA_BoxFrameType, A_BoxInfoTblNo) = A_ParaData   '罫線種名
+                G_BoxInfo(CA_BoxLineID, A_BoxInfoTblNo) = A_ParaData   '罫線種名
             Case "罫線カラー名"
-                G_BoxInfo(CA_BoxFrameColor, A_BoxInfoTblNo) = A_ParaData  '罫線カラー名
+                G_BoxInfo(CA_BoxLineColorID, A_BoxInfoTblNo) = A_ParaData  '罫線カラー名
             Case "罫線カラー濃度"
-                G_BoxInfo(CA_BoxFrameRate, A_BoxInfoTblNo) = F_ConvP(A_ParaData)   '罫線カラー濃度
+                G_BoxInfo(CA_BoxLineColorShade, A_BoxInfoTblNo) = F_ConvP(A_ParaData)   '罫線カラー濃度
             Case "罫線太さ"
-                G_BoxInfo(CA_BoxFrameWidth, A_BoxInfoTblNo) = F_ConvL(A_ParaData)   '罫線太さ
+                G_BoxInfo(CA_BoxLineThick, A_BoxInfoTblNo) = F_ConvL(A_ParaData)   '罫線太さ
             Case "塗潰しカラー名称"
-                G_BoxInfo(CA_BoxInColor, A_BoxInfoTblNo) = A_ParaData  '塗潰しカラー名称
+                G_BoxInfo(CA_BoxPaintColor, A_BoxInfoTblNo) = A_ParaData  '塗潰しカラー名称
             Case "塗潰しカラー濃度"
-                G_BoxInfo(CA_BoxInRate, A_BoxInfoTblNo) = F_ConvP(A_ParaData)   '塗潰しカラー濃度
+                G_BoxInfo(CA_BoxPaintColorShade, A_BoxInfoTblNo) = F_ConvP(A_ParaData)   '塗潰しカラー濃度
             Case "回り込み種類"
                 ' Both the numeric code and the Japanese name are accepted. "0", an empty value or
                 ' any unknown text all become no wrap.
                 Select Case A_ParaData
                     Case "3", "外周"
-                        G_BoxInfo(CA_BoxFlowType, A_BoxInfoTblNo) = LC_TEXTFLOW_WRAP    '1:外周 ⇒ 3:外周へ変更
+                        G_BoxInfo(CA_BoxAroundType, A_BoxInfoTblNo) = LC_TEXTFLOW_WRAP    '1:外周 ⇒ 3:外周へ変更
                     Case "2", "上下"
-                        G_BoxInfo(CA_BoxFlowType, A_BoxInfoTblNo) = LC_TEXTFLOW_UNDER_UPPER  '2:上下 ⇒ そのまま
+                        G_BoxInfo(CA_BoxAroundType, A_BoxInfoTblNo) = LC_TEXTFLOW_UNDER_UPPER  '2:上下 ⇒ そのまま
                     Case "1", "四角"
-                        G_BoxInfo(CA_BoxFlowType, A_BoxInfoTblNo) = LC_TEXTFLOW_RECT   '4:四角 ⇒ 1:四角へ変更
+                        G_BoxInfo(CA_BoxAroundType, A_BoxInfoTblNo) = LC_TEXTFLOW_RECT   '4:四角 ⇒ 1:四角へ変更
                     Case Else
-                        G_BoxInfo(CA_BoxFlowType, A_BoxInfoTblNo) = LC_TEXTFLOW_NOTHING         '0:無し ⇒ そのまま
+                        G_BoxInfo(CA_BoxAroundType, A_BoxInfoTblNo) = LC_TEXTFLOW_NOTHING         '0:無し ⇒ そのまま
                 End Select
             Case "折り返し種類"
                 ' An unknown or empty side falls back to the same LC_TEXTFLOW_NOTHING code used
                 ' for the wrap type.
                 Select Case A_ParaData
                     Case "2", "右側"
-                        G_BoxInfo(CA_BoxWrapSide, A_BoxInfoTblNo) = LC_TEXTFLOW_RIGHT       '2:右側
+                        G_BoxInfo(CA_BoxTurnType, A_BoxInfoTblNo) = LC_TEXTFLOW_RIGHT       '2:右側
                     Case "1", "左側"
-                        G_BoxInfo(CA_BoxWrapSide, A_BoxInfoTblNo) = LC_TEXTFLOW_LEFT       '1:左側
+                        G_BoxInfo(CA_BoxTurnType, A_BoxInfoTblNo) = LC_TEXTFLOW_LEFT       '1:左側
                     Case Else
-                        G_BoxInfo(CA_BoxWrapSide, A_BoxInfoTblNo) = LC_TEXTFLOW_NOTHING       '0:無し
+                        G_BoxInfo(CA_BoxTurnType, A_BoxInfoTblNo) = LC_TEXTFLOW_NOTHING       '0:無し
                 End Select
 
             Case "外周上アキ"

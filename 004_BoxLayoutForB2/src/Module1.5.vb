@@ -203,9 +203,9 @@ Partial Module Module1
                             & "テキスト=" & TaggedText)
             End If
 
-            If MyMin > F_MinMaxL Then
+            If A_Min > F_MinMaxL Then
                 F_MinMaxL = A_Min
-            ElseIf MyMax < F_MinMaxL Then
+            ElseIf A_Max < F_MinMaxL Then
                 F_MinMaxL = A_Max
             Else
                 F_MinMaxL = 0
@@ -371,5 +371,13 @@ Partial Module Module1
 
     End Function
 
+
+    ''' <summary>
+    ''' Evaluates an attribute value written as arithmetic, such as "(297-20)/2", through
+    ''' DataTable.Compute. Text that is no expression raises an error, which the callers catch.
+    ''' </summary>
+    Function myEval(A_Expression)
+        myEval = New System.Data.DataTable().Compute(A_Expression, "")
+    End Function
 
 End Module

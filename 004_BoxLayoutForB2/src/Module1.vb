@@ -89,6 +89,12 @@ Partial Module Module1
     Const CA_BoxAroundType = 15
     Const CA_BoxTurnType = 16
     Const CA_BoxChain = 54
+    ' Codes F_StoreBoxInfo stores, the same numbers F_Split_ParameterToBuffer gives these keys.
+    Const LC_FIG_RECT = 1, LC_FIG_CIRCLE = 2
+    Const LC_TEXTFLOW_NOTHING = 0, LC_TEXTFLOW_RECT = 1, LC_TEXTFLOW_UNDER_UPPER = 2, LC_TEXTFLOW_WRAP = 3
+    Const LC_TEXTFLOW_LEFT = 1, LC_TEXTFLOW_RIGHT = 2
+    Const LC_IMAGE_POSITION_UNDEFINED = 0, LC_IMAGE_POSITION_LEFT = 1, LC_IMAGE_POSITION_UP = 1
+    Const LC_IMAGE_POSITION_CENTER = 2, LC_IMAGE_POSITION_RIGHT = 3, LC_IMAGE_POSITION_DOWN = 3
     Const CA_DocuAreaNo = 58
     Const CA_PageAreaNo = 59
     Const CA_BoxOutputFlag = 64

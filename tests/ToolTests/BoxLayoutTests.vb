@@ -1,0 +1,128 @@
+Imports System.Text
+
+Public Class BoxLayoutTests
+    ' A work folder holding the shipped document as template and the tagged text (UTF-16).
+    Private Shared Function Folder(template As String, ParamArray tagged As String()) As String
+        Dim dir = Gui.TempDir()
+        File.WriteAllText(Path.Combine(dir, "sample.smd"), template)
+        File.WriteAllLines(Path.Combine(dir, "in.txt"), tagged.Select(Function(l) l.Replace("{dir}", dir)), Encoding.Unicode)
+        Return dir
+    End Function
+
+    Private Shared Function Sample() As String
+        Return File.ReadAllText(Path.Combine(Gui.Bin, "..", "stubs", "sample.smd"))
+    End Function
+
+    ' Runs make_lbox_para on the template, so /p: can name its .bxp.
+    Private Shared Function Parameters(dir As String) As String
+        Using g = New Gui("make_lbox_para.exe", "/i:" & Path.Combine(dir, "sample.smd"), "/l:" & Path.Combine(dir, "mlp.log"), "/w:" & dir & "/")
+            Assert.Equal(100, g.ExitCode())
+        End Using
+        Return "/p:" & Path.Combine(dir, "sample.bxp")
+    End Function
+
+    Private Shared Function Run(dir As String, ParamArray options As String()) As Integer
+        Dim args = {"/i:" & Path.Combine(dir, "in.txt"), "/t:" & Path.Combine(dir, "sample.smd"), "/s:本文",
+                    "/o:" & Path.Combine(dir, "out.smd"), "/w:" & dir & "/", "/l:" & Path.Combine(dir, "log.txt")}
+        Using g = New Gui("BoxLayoutForB2.exe", args.Concat(options).ToArray())
+            Return g.ExitCode()
+        End Using
+    End Function
+
+    Private Shared Function Script(dir As String) As String
+        Return File.ReadAllText(Path.Combine(dir, "WrkMyScript.txt"), Gui.Sjis)
+    End Function
+
+    ' The cells and boxes of the tagged text become areas and page lines of the script, their text
+    ' goes to box files, the body text is imported, and the saved output keeps what the script ran.
+    <Fact>
+    Public Sub LaysBoxesOutRunsTheScriptAndSaves()
+        Dim dir = Folder(Sample(), "<""LBox"">コマ名=A1", "<""LBox"">BOX名=見出し", "タイトル一", "<""LBox"">本文開始", "本文の一行")
+        Assert.Equal(100, Run(dir, Parameters(dir)))
+        Dim text = Script(dir)
+        Assert.Contains("#-- エリア番号:2, Box S/N:3, Box名:見出し, コマ名:A1", text)
+        Assert.Contains("P" & vbTab & "1" & vbTab & """標準""" & vbTab & """本文""", text)
+        Assert.Contains("A" & vbTab & "2" & vbTab, text)
+        Assert.Contains("タイトル一", File.ReadAllText(Path.Combine(dir, "WrkBox00000001.txt"), Encoding.Unicode))
+        Dim output = File.ReadAllText(Path.Combine(dir, "out.smd"))
+        Assert.Contains("<Script>#Created by BoxLayoutForB2", output)
+        Assert.Contains("本文" & vbTab & "本文の一行", output)
+        Assert.Contains("<FigName>Shape1</FigName>", output)
+    End Sub
+
+    ' Without /p:, the tagged text's first line names the document, and make_lbox_para makes its .bxp.
+    <Fact>
+    Public Sub TaggedTextNamesTheParameterFile()
+        Dim dir = Folder(Sample(), "<""LBox"">コマ定義ファイル={dir}/sample.smd", "<""LBox"">コマ名=B1", "<""LBox"">BOX名=本文", "本文")
+        Assert.Equal(100, Run(dir))
+        Assert.True(File.Exists(Path.Combine(dir, "sample.bxp")))
+        Assert.Contains("Box名:本文, コマ名:B1", Script(dir))
+    End Sub
+
+    ' /ov removes the section's body text and the frames inside its text area; other sections keep theirs.
+    <Fact>
+    Public Sub OverwriteClearsTheSection()
+        Dim template = Sample().Replace("</Document>", "<BodyText>本文" & vbTab & "古い本文</BodyText></Document>")
+        Dim dir = Folder(template, "<""LBox"">コマ名=A1", "<""LBox"">BOX名=見出し", "新しい見出し")
+        Assert.Equal(100, Run(dir, Parameters(dir), "/ov"))
+        Dim output = File.ReadAllText(Path.Combine(dir, "out.smd"))
+        Assert.DoesNotContain("古い本文", output)
+        Assert.DoesNotContain("<FigName>Shape1</FigName>", output)
+        Assert.Contains("<FigName>Shape7</FigName>", output)
+    End Sub
+
+    ' Without arguments the usage message shows; without /o: the run ends the same way, unseen.
+    <Fact>
+    Public Sub UsageEndsWith101()
+        Using g = New Gui("BoxLayoutForB2.exe")
+            g.Key(g.Window("起動エラー"), "Return")
+            Assert.Equal(101, g.ExitCode())
+        End Using
+        Dim dir = Folder(Sample(), "<""LBox"">コマ名=A1")
+        Using g = New Gui("BoxLayoutForB2.exe", "/i:" & Path.Combine(dir, "in.txt"), "/t:" & Path.Combine(dir, "sample.smd"), "/l:" & Path.Combine(dir, "log.txt"), "/w:" & dir)
+            Assert.Equal(101, g.ExitCode())
+        End Using
+    End Sub
+
+    ' Values are evaluated as arithmetic in the unit of the parameter file; out-of-range or invalid
+    ' values are clamped to the nearest bound (文字幅 and 文字高 at least 0.25 mm).
+    <Fact>
+    Public Sub TagValuesAreEvaluatedAndClamped()
+        Dim dir = Folder(Sample(), "<""LBox"">コマ名=A1", "<""LBox"">BOX名=見出し 幅=(100-20)/2 文字幅=0.1 文字高=abc", "見出し")
+        Assert.Equal(100, Run(dir, Parameters(dir)))
+        Dim line = Script(dir).Split({vbCrLf}, StringSplitOptions.None).SkipWhile(Function(l) Not l.Contains("Box名:見出し")).ElementAt(1)
+        Dim fields = line.Split(ChrW(9))
+        Assert.Equal({"T", "1", "400000", "150000"}, fields.Take(4))
+        Assert.Equal({"2500", "2500"}, fields.Skip(22).Take(2))
+    End Sub
+
+    ' The free-space search stacks cells down the page; a cell that no longer fits goes to a new
+    ' page of the section.
+    <Fact>
+    Public Sub CellsFillThePageThenOverflow()
+        Dim lines As New List(Of String)
+        For i = 1 To 5
+            lines.AddRange({"<""LBox"">コマ名=A1", "<""LBox"">BOX名=見出し", "見出し" & i})
+        Next
+        Dim dir = Folder(Sample(), lines.ToArray())
+        Assert.Equal(100, Run(dir, Parameters(dir)))
+        Dim pages = Script(dir).Split({"# === Page Nombre "}, StringSplitOptions.None)
+        Assert.Contains("A" & vbTab & "2" & vbTab & "1100005" & vbTab & "250000" & vbTab, pages(1))
+        Assert.Contains("A" & vbTab & "5" & vbTab & "1100005" & vbTab & "1150000" & vbTab, pages(1))
+        Assert.Contains("A" & vbTab & "8" & vbTab & "1100005" & vbTab & "250000" & vbTab, pages(2))
+        Assert.Equal(3, File.ReadAllText(Path.Combine(dir, "out.smd")).Split({"<Page Section=""本文"""}, StringSplitOptions.None).Length - 1)
+    End Sub
+
+    ' チェーン先Box名 links two text boxes: the chain's boxes are numbered in chain order, the first
+    ' area points to the next, and only the first takes the chained text file.
+    <Fact>
+    Public Sub ChainLinksBoxesInOrder()
+        Dim dir = Folder(Sample(), "<""LBox"">コマ名=A1", "<""LBox"">BOX名=見出し チェーン先Box名=本文", "前半",
+                         "<""LBox"">コマ名=B1", "<""LBox"">BOX名=本文", "後半")
+        Assert.Equal(100, Run(dir, Parameters(dir)))
+        Dim text = Script(dir)
+        Assert.Contains("#-- エリア番号:3, Box S/N:4, Box名:本文, コマ名:B1", text)
+        Assert.Contains(vbTab & "-1" & vbTab & "-1" & vbTab & "0" & vbTab & "3" & vbTab & "f" & vbTab & """" & dir & "/\WrkChain00000001.txt""", text)
+        Assert.Contains(vbTab & "0" & vbTab & "2" & vbTab & "-1" & vbTab & "-1" & vbTab & "f" & vbTab & vbCrLf, text)
+    End Sub
+End Class
