@@ -74,11 +74,11 @@ namespace DialogTests
             }
         }
 
-        // 取込 runs the helper through Wscript; the list's lines follow 全て, so Down picks the first.
-        [Fact]
-        public void ImportFillsTheSectionList()
+        // 取込 runs the helper through Wscript; the list's lines follow 全て, so a second Down picks the
+        // first. Returns the settings saved after picking it.
+        string ImportAndPickTheFirst(string helperBody)
         {
-            using (var gui = Start("printf '序章\\r\\n本編\\r\\n' | iconv -f utf-8 -t cp932 > \"$2\"\n"))
+            using (var gui = Start(helperBody))
             {
                 string w = gui.Window("GetSection");
                 gui.Click(w, 437, 88, DesignWidth); // 取込
@@ -88,23 +88,19 @@ namespace DialogTests
                 gui.Key(w, "Return");
                 Assert.Equal(0, gui.Exit());
             }
-            Assert.Contains("Section=序章\n", Saved());
+            return Saved();
+        }
+
+        [Fact]
+        public void ImportFillsTheSectionList()
+        {
+            Assert.Contains("Section=序章\n", ImportAndPickTheFirst("printf '序章\\r\\n本編\\r\\n' | iconv -f utf-8 -t cp932 > \"$2\"\n"));
         }
 
         [Fact]
         public void ImportOfAnEmptyListLeavesAllSections()
         {
-            using (var gui = Start(": > \"$2\"\n"))
-            {
-                string w = gui.Window("GetSection");
-                gui.Click(w, 437, 88, DesignWidth);
-                gui.Click(w, 200, 89, DesignWidth);
-                gui.Key(w, "Down"); // the first Down selects 全て
-                gui.Key(w, "Down");
-                gui.Key(w, "Return");
-                Assert.Equal(0, gui.Exit());
-            }
-            Assert.Contains("Section=全て\n", Saved());
+            Assert.Contains("Section=全て\n", ImportAndPickTheFirst(": > \"$2\"\n"));
         }
 
         // The checkbox enables the path box and 参照, which opens the file dialog.

@@ -63,10 +63,10 @@ Public Class GetB2SectionTests
         End Using
     End Sub
 
-    ' 取込 runs the helper through Wscript; the list's lines follow 全て, so a second Down picks the first.
-    <Fact>
-    Public Sub ImportFillsTheSectionList()
-        Using g = Start("printf '序章\r\n本編\r\n' | iconv -f utf-8 -t cp932 > ""$2""" & vbLf)
+    ' 取込 runs the helper through Wscript; the list's lines follow 全て, so a second Down picks the
+    ' first. Returns the settings saved after picking it.
+    Private Function ImportAndPickTheFirst(helperBody As String) As String
+        Using g = Start(helperBody)
             Dim w = g.Window("GetSection")
             g.Click(w, 436, 90, DesignWidth) ' 取込
             g.Click(w, 202, 91, DesignWidth) ' セクション
@@ -75,20 +75,16 @@ Public Class GetB2SectionTests
             g.Key(w, "Return")
             Assert.Equal(0, g.ExitCode())
         End Using
-        Assert.Contains("Section=序章" & vbLf, Saved())
+        Return Saved()
+    End Function
+
+    <Fact>
+    Public Sub ImportFillsTheSectionList()
+        Assert.Contains("Section=序章" & vbLf, ImportAndPickTheFirst("printf '序章\r\n本編\r\n' | iconv -f utf-8 -t cp932 > ""$2""" & vbLf))
     End Sub
 
     <Fact>
     Public Sub ImportOfAnEmptyListLeavesAllSections()
-        Using g = Start(": > ""$2""" & vbLf)
-            Dim w = g.Window("GetSection")
-            g.Click(w, 436, 90, DesignWidth)
-            g.Click(w, 202, 91, DesignWidth)
-            g.Key(w, "Down")
-            g.Key(w, "Down")
-            g.Key(w, "Return")
-            Assert.Equal(0, g.ExitCode())
-        End Using
-        Assert.Contains("Section=全て" & vbLf, Saved())
+        Assert.Contains("Section=全て" & vbLf, ImportAndPickTheFirst(": > ""$2""" & vbLf))
     End Sub
 End Class
