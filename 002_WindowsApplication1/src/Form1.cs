@@ -143,6 +143,7 @@ namespace WindowsApplication1
                 StreamReader Stream = null;
                 try
                 {
+                    Text = string.Empty;
                     // Code page 932 is used for decoding, whatever the writer's encoding.
                     Stream = new StreamReader(File, System.Text.Encoding.GetEncoding(932));
                     while (!Stream.EndOfStream)

@@ -431,8 +431,8 @@ Module Module1
         ' three lists must stay aligned. With no frame or page row, the empty row 1 from the
         ' initial ReDim is still written.
         For G_iKomaNo = 0 To UBound(G_KomaInfo, 2)
-            G_stm2.WriteLine("		<if name=""" & G_KomaInfo(2, G_iKomaNo) & """ contents=""" & G_iKomaNo + 1 & """>")
-            G_stm2.WriteLine("			<style_bun name=""" & G_KomaInfo(0, G_iKomaNo) & """ contents=""" & G_iKomaNo + 1 & """/></if>")
+            G_stm2.WriteLine("		<if name=""" & System.Security.SecurityElement.Escape(G_KomaInfo(2, G_iKomaNo)) & """ contents=""" & G_iKomaNo + 1 & """>")
+            G_stm2.WriteLine("			<style_bun name=""" & System.Security.SecurityElement.Escape(G_KomaInfo(0, G_iKomaNo)) & """ contents=""" & G_iKomaNo + 1 & """/></if>")
         Next G_iKomaNo
 
         G_stm2.WriteLine("	</procedure_flow>")
@@ -489,15 +489,15 @@ Module Module1
         ' Both names derive from the .mss path: "a.mss" gives "a_完成.smd" and "a.txt".
         G_out_b2_file = Replace(G_out_mss, ".mss", "_完成.smd")
         G_out_b2_tag = Replace(G_out_mss, ".mss", ".txt")
-        G_stm2.WriteLine("		<template_doc fname=""" & G_in_b2_file & """ section=""" & G_section & """>")
-        G_stm2.WriteLine("			<section name=""" & G_section & """/></template_doc>")
+        G_stm2.WriteLine("		<template_doc fname=""" & System.Security.SecurityElement.Escape(G_in_b2_file) & """ section=""" & System.Security.SecurityElement.Escape(G_section) & """>")
+        G_stm2.WriteLine("			<section name=""" & System.Security.SecurityElement.Escape(G_section) & """/></template_doc>")
         G_stm2.WriteLine("		<!--★ タグ付きテキスト（成果物） ★-->")
         G_stm2.WriteLine("		<test_output_text fname=""" & G_BaseFolder & "\usr\work\テスト用tag付き.txt"" encoding=""Unicode"" open=""no""/>")
-        G_stm2.WriteLine("		<output_text fname=""" & G_out_b2_tag & """ encoding=""Unicode"" open=""no""/>")
+        G_stm2.WriteLine("		<output_text fname=""" & System.Security.SecurityElement.Escape(G_out_b2_tag) & """ encoding=""Unicode"" open=""no""/>")
 
         G_stm2.WriteLine("		<!--★ 文書ファイル（成果物） ★-->")
         G_stm2.WriteLine("		<test_output_doc output=""no"" fname=""" & G_BaseFolder & "\usr\work\プレビュー.smd"" open=""no""/>")
-        G_stm2.WriteLine("		<output_doc output=""yes"" fname=""" & G_out_b2_file & """ open=""yes""/>")
+        G_stm2.WriteLine("		<output_doc output=""yes"" fname=""" & System.Security.SecurityElement.Escape(G_out_b2_file) & """ open=""yes""/>")
 
         G_stm2.WriteLine("		<!--★ 中間ファイル ★-->")
         G_stm2.WriteLine("		<intermediate process=""record_selection"" output=""yes"" fname=""" & G_BaseFolder & "\usr\work\行抽出後.tsv"" encoding=""Unicode""/>")
@@ -579,12 +579,13 @@ Module Module1
         On Error Resume Next
         Err.Clear()
 
-        G_ExecuteStr = "make_lbox_para.exe /alert /keep_open "
+        G_ExecuteStr = "make_lbox_para.exe"" /alert /keep_open "
         On Error Resume Next
         Err.Clear()
-        ' Only the layout path is quoted. The command starts from G_ExeFolder, which ends in a
-        ' backslash.
-        G_ExecuteStr = G_ExeFolder & G_ExecuteStr & """" & A_param_file & """ /w:" & A_work_folder & " /l:" & A_log_file
+        ' Every path is quoted, so spaces stay inside it. The command starts from G_ExeFolder,
+        ' which ends in a backslash. The work folder ends in one too, doubled before its closing
+        ' quote so that it does not escape the quote.
+        G_ExecuteStr = """" & G_ExeFolder & G_ExecuteStr & """" & A_param_file & """ /w:""" & A_work_folder & "\"" /l:""" & A_log_file & """"
         F_LogOut("★★ パラメター作成の起動 ★★")
         F_LogOut("ExecuteStr = " & G_ExecuteStr)
         ' Window style 0 hides the helper, and True waits for it and returns its exit code.

@@ -62,7 +62,7 @@ Partial Module Module1
             ' Both quotes are kept: Left keeps the opening one and Mid from A_endsrch keeps the
             ' closing one.
             G_text = Left(G_text, A_srch) & A_temptext & Mid(G_text, A_endsrch + 0)
-            A_ptr = A_endsrch + 1
+            A_ptr = A_srch + Len(A_temptext) + 2
         Loop
         F_ReplaceSpace = G_text
         A_temptext = F_QuitIfError("F_ReplaceSpace")
@@ -70,9 +70,9 @@ Partial Module Module1
     '**************************************************************************************
     Function F_EncWquot(A_Text) As Object
         ' Only text containing a space is quoted, so a path can be passed as one command-line
-        ' argument.
+        ' argument. A trailing backslash is doubled so that it does not escape the closing quote.
         If InStr(A_Text, " ") > 0 Then
-            F_EncWquot = Chr(34) & A_Text & Chr(34) '文字列全体が引用符で括られている物を返す
+            F_EncWquot = Chr(34) & A_Text & IIf(Right(A_Text, 1) = "\", "\", "") & Chr(34) '文字列全体が引用符で括られている物を返す
         Else
             F_EncWquot = A_Text
         End If
@@ -123,7 +123,7 @@ Partial Module Module1
         Dim A_pageversion, A_bunner, A_page_version As Object
         Dim A_debugcomstr As Object
 
-        A_ExecuteStr = G_ExeFolder & "make_lbox_para.exe "
+        A_ExecuteStr = F_EncWquot(G_ExeFolder & "make_lbox_para.exe") & " "
         ' Only arguments starting with /vi, /ke or /cl are passed on to the generator.
         For A_i = 0 To A_Arg.Count - 1
             Select Case Left(A_Arg(A_i), 3)

@@ -37,7 +37,7 @@ Partial Module Module1
                 F_LogOut("Error of CreateObject(MCSmart.Application) for OutFile：" & W_result & "回目（Err." & Err.Number & ":" & Err.Description & "）")
             End If
 		Next 
-		If W_result >= LOOP_END Then
+		If W_result > LOOP_END Then
 			F_msg_quit("MC-Smart起動エラー。異常終了。")
 		End If
 		

@@ -85,7 +85,7 @@ Partial Module Module1
                 w_startpg = w_startpg + 1
             Else
                 If w_LoopPtr > EndPtr Then
-                    G_WorkF.Write("P" & vbTab & 1 & vbTab)
+                    G_WorkF.Write("P" & vbTab & w_startpg & vbTab)
                     '--- section  ---
                     G_WorkF.Write(Chr(34) & G_PageInfoTbl(0, w_LoopPtr - 1) & Chr(34) & vbTab)
                     G_WorkF.Write(Chr(34) & G_PageInfoTbl(1, w_LoopPtr - 1) & Chr(34) & vbCrLf)
@@ -179,11 +179,11 @@ Partial Module Module1
             End If
             ' Degrees become radians with the sign flipped, so 90 becomes -π/2.
             w_rot = -1 * W_DD * w_rot / 180
-            ' Example: width 100, height 50, rotation 90 give -50 here and -100 below, so the
-            ' upright box is 50 wide and 100 high.
-            w_wika = w_wi * Math.Cos(w_rot) + w_he * Math.Sin(w_rot)
-            w_he2 = w_wi * Math.Sin(w_rot) + w_he * Math.Cos(w_rot)
-            ' Sine and cosine go negative for some angles, so both extents are made positive.
+            ' The box bounding the rotated one. Example: width 100, height 50, rotation 90 give 50
+            ' here and 100 below, so the upright box is 50 wide and 100 high.
+            w_wika = Math.Abs(w_wi * Math.Cos(w_rot)) + Math.Abs(w_he * Math.Sin(w_rot))
+            w_he2 = Math.Abs(w_wi * Math.Sin(w_rot)) + Math.Abs(w_he * Math.Cos(w_rot))
+            ' Both extents are positive already; the checks below leave them as they are.
             If w_wika < 0 Then
                 w_wika = 0 - w_wika
             End If

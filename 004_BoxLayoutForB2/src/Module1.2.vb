@@ -480,6 +480,7 @@ Partial Module Module1
             F_Save_BoxLayTbl(G_BoxLayTbCnt)
 
         Loop
+        TagF.Close()
 
         G_LineNo = 0
         ' The last box row has no following koma or box tag to trigger its flush, so its text is
@@ -935,7 +936,7 @@ Partial Module Module1
                     Case 3 ' 図形
                         G_WorkF.Write("3")
                     Case Else
-                        F_msg_quit("形状種エラー（" & G_BoxLayTb(4, G_BoxLayTbCnt) & "）。（矩形｜円/楕円｜図形）なし。コマ名=" & G_KomaInfo(G_BoxLayTb(1, G_BoxLayTbCnt), G_KomaInfoTblNo) & " BOX名=" & G_BoxLayTb(3, G_BoxLayTbCnt) & " エラー終了")
+                        F_msg_quit("形状種エラー（" & G_BoxLayTb(4, G_BoxLayTbCnt) & "）。（矩形｜円/楕円｜図形）なし。コマ名=" & G_KomaLayTb(10, G_BoxLayTb(1, G_BoxLayTbCnt)) & " BOX名=" & G_BoxLayTb(3, G_BoxLayTbCnt) & " エラー終了")
                 End Select
 
                 ' Field order must follow the "# T", "# I" and "# D" header lines above: common
@@ -1024,8 +1025,8 @@ Partial Module Module1
         ' then reopened from that file. F_SetSectionPages runs only after the reopen.
         Err.Clear()
         G_B2Doc.SaveAs(G_out_b2_doc)
-        F_LogOut("別名保存終了 for Debug1「" & G_out_b2_doc & "」")
         F_QuitIfError("MC-Smart文書の別名保存エラー")
+        F_LogOut("別名保存終了 for Debug1「" & G_out_b2_doc & "」")
 
         CreateB2ObjectByOutfileAgain()
         F_LogOut("MC-Smart文書再オープン for Debug1「" & G_out_b2_doc & "」")
@@ -1213,8 +1214,8 @@ Partial Module Module1
         ' script starts from. WrkDebug.vbs below opens this copy and runs WrkMyScript.txt on it,
         ' replaying step 5, and exits with the script's status.
         G_B2Doc.SaveAs(G_Debug_b2_doc)
-        F_LogOut("別名保存終了 for Debug2「" & G_Debug_b2_doc & "」")
         F_QuitIfError("MC-Smart文書の別名保存エラー")
+        F_LogOut("別名保存終了 for Debug2「" & G_Debug_b2_doc & "」")
 
 
         '-- デバッグ用VBS、Docファイルを生成　
@@ -1232,6 +1233,7 @@ Partial Module Module1
         G_WorkVbsF.Write("Set doc = app.Documents.Open(""" & G_Debug_b2_doc & """)" & vbCrLf)
         G_WorkVbsF.Write("MyStaus = app.ExecuteMyScript(""" & G_BoxTxtF & """)" & vbCrLf)
         G_WorkVbsF.Write("Wscript.quit MyStaus" & vbCrLf)
+        G_WorkVbsF.Close()
         G_WorkVbsF = Nothing
         If Err.Number <> 0 Then
             F_msg_quit("エラー番号 " & Err.Number & " (G_DebugVbsF=" & G_DebugVbsF & ")" & Err.Description)
@@ -1265,6 +1267,7 @@ Partial Module Module1
         System.Threading.Thread.Sleep(1000)
 
         G_B2Doc.SaveAs(G_out_b2_doc)
+        F_QuitIfError("MC-Smart文書の別名保存エラー")
         F_LogOut("別名保存終了「" & G_out_b2_doc & "」")
         If G_visible = False Or G_doc_close = True Then
             G_appMCB2.Documents.CloseAll()

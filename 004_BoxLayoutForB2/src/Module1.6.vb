@@ -376,7 +376,7 @@ Partial Module Module1
                 L_Space = F_FindSpaceLowerRight(L_X0, L_Y0, L_kwn, L_khn, L_pn, L_PgWn, L_PgHn)
                 If L_Space(2) > 0 Then Exit Do
                 L_Hit_i = L_Hit_i + 1
-                If L_Hit_i > L_CellCnt Then
+                If L_Hit_i >= L_CellCnt Then
                     Exit Do
                 Else
                     Continue Do
@@ -393,6 +393,7 @@ Partial Module Module1
                 ' No space on the same y line.
                 If L_Xn < 0 Then
                     L_Xn = 0
+                    L_CurXn = 0
                     ' y = row change.
                     L_Yn = (L_Yn + L_GridHn)
                     If L_Yn > L_PgHn Then

@@ -2,7 +2,8 @@ Partial Module Module1
 
 	Sub Main(ByVal G_Arg() As String)
 		' With this in effect for all of Main, a failing call leaves its target unchanged and
-		' execution continues, so explicit checks like the one on G_B2Doc are what stop a bad run.
+		' execution continues, so explicit checks like the one on G_B2Doc and the F_QuitIfError
+		' calls after the file writes are what stop a bad run.
 		On Error Resume Next
 
 		Dim Pno As Object
@@ -258,7 +259,7 @@ Partial Module Module1
 
 		End If
 
-		If i >= B_suu Then
+		If i > B_suu Then
 			Call F_msg_quit("MC-Smart起動エラー。異常終了。")
 		End If
 
@@ -606,11 +607,13 @@ Partial Module Module1
 		Next Row_
 
 		Ret.Close()
+		Call F_QuitIfError("Main")
 		' ======================================================================
 		'-- Save parameter data  10-1-2． パラメータヘッダーの出力　------------------
 		' ======================================================================
 		Call F_LogOut("10-1-2．パラメータヘッダーの出力")
 		Call F_OutPara("")
+		Call F_QuitIfError("Main")
 		If G_Modify = True Then
 			Call F_OutPara(wk_StartP)
 		Else

@@ -416,7 +416,7 @@ Partial Module Module1
         ' A positive A_MaxLineID overrides the computed count.
         If A_MaxLineID > 0 Then
             F_GetGridSuuM = A_MaxLineID
-        ElseIf A_GridW + A_SpaceW = 0 Then
+        ElseIf A_GridW = 0 Then
             F_GetGridSuuM = 1
         Else
             ' Rounds half up. With width 98, space 2 and grid 20: (98+2)/20 = 5, and Int(5.5) = 5.

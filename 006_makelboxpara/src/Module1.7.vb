@@ -131,10 +131,9 @@ Partial Module Module1
         h = a_h
         ' These are the width and height of the box bounding the rotated rectangle. With w=100,
         ' h=50 and 90 degrees, cos is 0 and sin is 1, so wc=50 and hc=100.
-        wc = Cos * a_w + Sin * a_h
-        hc = Cos * a_h + Sin * a_w
-        ' Shifts the origin so the centre stays put; in the example, x1 = x-25 and y1 = y+25. This
-        ' uses the signed wc and hc, before their sign is flipped below.
+        wc = Math.Abs(Cos * a_w) + Math.Abs(Sin * a_h)
+        hc = Math.Abs(Cos * a_h) + Math.Abs(Sin * a_w)
+        ' Shifts the origin by half the size change; in the example, x1 = x-25 and y1 = y+25.
         x1 = a_x - (a_w - wc) / 2
         y1 = a_y - (a_h - hc) / 2
 
@@ -143,8 +142,7 @@ Partial Module Module1
         'オブジェクトの左上が移動するが、左下（たて狭い横長）を基点に
         'するときはこの逆になる。
         If wc < 0 Then
-            ' Between 90 and 270 degrees the sum can go negative. At 180 degrees wc = -100 and is
-            ' made 100 here, while x1 was already set to x-100.
+            ' wc and hc are sums of absolute values, so this no longer changes them.
             wc = 0 - wc
         End If
         If hc < 0 Then

@@ -59,6 +59,21 @@ Public Class BoxLayoutTests
         Assert.Contains("Box名:本文, コマ名:B1", Script(dir))
     End Sub
 
+    ' Installed in a folder whose name has a space, with the work folder named so too, the
+    ' parameter file is still made.
+    <Fact>
+    Public Sub RunsFromAFolderWithASpace()
+        Dim tool = Gui.InstalledIn("tool set")
+        Dim dir = Folder(Sample(), "<""LBox"">コマ定義ファイル={dir}/sample.smd", "<""LBox"">コマ名=A1", "<""LBox"">BOX名=見出し", "見出し")
+        Dim work = Path.Combine(dir, "my work")
+        Directory.CreateDirectory(work)
+        Using g = New Gui(Path.Combine(tool, "BoxLayoutForB2.exe"), "/i:" & Path.Combine(dir, "in.txt"), "/t:" & Path.Combine(dir, "sample.smd"), "/s:本文",
+                          "/o:" & Path.Combine(dir, "out.smd"), "/w:" & work, "/l:" & Path.Combine(work, "log.txt"))
+            Assert.Equal(100, g.ExitCode())
+        End Using
+        Assert.True(File.Exists(Path.Combine(dir, "sample.bxp")))
+    End Sub
+
     ' /ov removes the section's body text and the frames inside its text area; other sections keep theirs.
     <Fact>
     Public Sub OverwriteClearsTheSection()
@@ -96,6 +111,44 @@ Public Class BoxLayoutTests
         Assert.Equal({"2500", "2500"}, fields.Skip(22).Take(2))
     End Sub
 
+    ' Spaces inside each of several quoted values stay in that value.
+    <Fact>
+    Public Sub QuotedValuesKeepTheirSpaces()
+        Dim dir = Folder(Sample(), "<""LBox"">コマ名=A1", "<""LBox"">BOX名=見出し 書体名=""A B"" 組版モード名=""C D""", "見出し")
+        Assert.Equal(100, Run(dir, Parameters(dir)))
+        Dim line = Script(dir).Split({vbCrLf}, StringSplitOptions.None).SkipWhile(Function(l) Not l.Contains("Box名:見出し")).ElementAt(1)
+        Assert.Contains(vbTab & """A B""" & vbTab, line)
+        Assert.EndsWith(vbTab & """C D""", line)
+    End Sub
+
+    ' A rotated box is placed by the box bounding it: 400 x 150 at 45 degrees takes 388.9 each way.
+    <Fact>
+    Public Sub RotatedBoxTakesItsBoundingBox()
+        Dim dir = Folder(Sample(), "<""LBox"">コマ名=A1", "<""LBox"">BOX名=見出し 幅=40 高さ=15 回転角度=45", "見出し")
+        Assert.Equal(100, Run(dir, Parameters(dir)))
+        Dim line = Script(dir).Split({vbCrLf}, StringSplitOptions.None).SkipWhile(Function(l) Not l.Contains("Box名:見出し")).ElementAt(1)
+        Assert.Equal({"388909", "388909"}, line.Split(ChrW(9)).Skip(2).Take(2))
+    End Sub
+
+    ' Pages after the section are kept, each run of pages with its count.
+    <Fact>
+    Public Sub PagesAfterTheSectionKeepTheirCount()
+        Dim dir = Folder(Sample().Replace("</Document>", "<Page Section=""付録"" Master=""標準""/><Page Section=""奥付"" Master=""標準""/></Document>"),
+                         "<""LBox"">コマ名=A1", "<""LBox"">BOX名=見出し", "見出し")
+        Assert.Equal(100, Run(dir, Parameters(dir)))
+        Dim text = Script(dir)
+        Assert.Contains("P" & vbTab & "2" & vbTab & """標準""" & vbTab & """付録""" & vbCrLf, text)
+        Assert.Contains("P" & vbTab & "1" & vbTab & """標準""" & vbTab & """奥付""" & vbCrLf, text)
+    End Sub
+
+    ' An output that cannot be saved stops the run with 101.
+    <Fact>
+    Public Sub FailedSaveEndsWith101()
+        Dim dir = Folder(Sample(), "<""LBox"">コマ名=A1", "<""LBox"">BOX名=見出し", "見出し")
+        Assert.Equal(101, Run(dir, Parameters(dir), "/o:" & Path.Combine(dir, "missing", "out.smd")))
+        Assert.Contains("MC-Smart文書の別名保存エラー", File.ReadAllText(Path.Combine(dir, "log.txt"), Encoding.Unicode))
+    End Sub
+
     ' The free-space search stacks cells down the page; a cell that no longer fits goes to a new
     ' page of the section.
     <Fact>
@@ -111,6 +164,19 @@ Public Class BoxLayoutTests
         Assert.Contains("A" & vbTab & "5" & vbTab & "1100005" & vbTab & "1150000" & vbTab, pages(1))
         Assert.Contains("A" & vbTab & "8" & vbTab & "1100005" & vbTab & "250000" & vbTab, pages(2))
         Assert.Equal(3, File.ReadAllText(Path.Combine(dir, "out.smd")).Split({"<Page Section=""本文"""}, StringSplitOptions.None).Length - 1)
+    End Sub
+
+    ' Free placement (揃え other than 格子) searches each row from the left again: the cell fits
+    ' beside the item of the second row that ends where the search of the first row stopped.
+    <Fact>
+    Public Sub FreePlacementSearchesEachRow()
+        Dim dir = Folder(Sample(), "<""LBox"">コマ名=A1 積木方向=0 コマ位置=0,0 コマ幅=100 コマ高=30", "<""LBox"">BOX名=見出し", "a",
+                         "<""LBox"">コマ名=A1 コマ位置=50,0 コマ幅=100 コマ高=30", "<""LBox"">BOX名=見出し", "b",
+                         "<""LBox"">コマ名=A1 コマ位置=0,30 コマ幅=100 コマ高=30", "<""LBox"">BOX名=見出し", "c",
+                         "<""LBox"">コマ名=B1 揃え=段組 コマ幅=40 コマ高=30", "<""LBox"">BOX名=本文", "d")
+        Assert.Equal(100, Run(dir, Parameters(dir)))
+        Dim pages = Script(dir).Split({"# === Page Nombre "}, StringSplitOptions.None)
+        Assert.Contains("A" & vbTab & "11" & vbTab & "1199995" & vbTab & "600000" & vbTab, pages(1))
     End Sub
 
     ' チェーン先Box名 links two text boxes: the chain's boxes are numbered in chain order, the first

@@ -88,6 +88,36 @@ Public Class BoxMXPMakerTests
         Assert.Contains(W("画像ファイル=~C:\images\＜C xF=~画像列~/＞.jpg~￥ｎ"), mss)
     End Sub
 
+    ' Installed in a folder whose name has a space, with the document and work folder in one
+    ' too, the helper still starts and gets whole paths.
+    <Fact>
+    Public Sub RunsFromAFolderWithASpace()
+        Dim tool = Gui.InstalledIn("tool set")
+        Dim dir = Path.Combine(Path.GetDirectoryName(Document()), "my work")
+        Directory.CreateDirectory(dir)
+        Dim doc = Path.Combine(dir, "sample.smd")
+        File.Copy(Path.Combine(Gui.Bin, "..", "stubs", "sample.smd"), doc)
+        Using g = New Gui(Path.Combine(tool, "BoxMXPMaker.exe"), doc, "/l:" & Path.Combine(dir, "log.txt"), "/w:" & dir)
+            Assert.Equal(100, g.ExitCode())
+        End Using
+        Assert.Contains("コマ名=A1", Sheet(doc))
+    End Sub
+
+    ' Frame and section names and paths with & or " keep the sheet well-formed XML.
+    <Fact>
+    Public Sub NamesAndPathsAreEscapedInTheSheet()
+        Dim dir = Path.Combine(Path.GetDirectoryName(Document()), "R&D")
+        Directory.CreateDirectory(dir)
+        Dim doc = Path.Combine(dir, "sample.smd")
+        File.WriteAllText(doc, File.ReadAllText(Path.Combine(Gui.Bin, "..", "stubs", "sample.smd")).Replace("コマ名=A1", "コマ名=Q&amp;&quot;A&quot;"))
+        Assert.Equal(100, Run(doc, "/s:本文&付録"))
+        Dim parsed = Xml.Linq.XDocument.Parse(Sheet(doc))
+        Assert.Contains(parsed.Descendants("if"), Function(e) CStr(e.Attribute("name")) = "Q&""A""")
+        Dim template = parsed.Descendants("template_doc").Single()
+        Assert.Equal(doc, CStr(template.Attribute("fname")))
+        Assert.Equal("本文&付録", CStr(template.Attribute("section")))
+    End Sub
+
     ' Without arguments, or with an input other than .smd, the usage message shows and the code is 101.
     <Fact>
     Public Sub UsageEndsWith101()

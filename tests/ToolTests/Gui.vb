@@ -59,6 +59,16 @@ Public NotInheritable Class Gui
         If Not process.HasExited Then process.Kill()
     End Sub
 
+    ' A copy of bin/ in a new folder of the given name, as if the tools were installed there.
+    Public Shared Function InstalledIn(name As String) As String
+        Dim dir = Path.Combine(TempDir(), name)
+        Directory.CreateDirectory(dir)
+        For Each f In Directory.GetFiles(Bin)
+            File.Copy(f, Path.Combine(dir, Path.GetFileName(f)))
+        Next
+        Return dir
+    End Function
+
     Public Shared Function TempDir() As String
         Dim dir = Path.Combine(Path.GetTempPath(), "tooltest-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)

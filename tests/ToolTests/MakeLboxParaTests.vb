@@ -81,6 +81,30 @@ Public Class MakeLboxParaTests
         Assert.Contains("格子サイズ横=41" & vbLf & "格子サイズ縦=31" & vbLf & "格子数横=3" & vbLf, text)
     End Sub
 
+    ' A rotated box is measured by the box bounding it: turned half round it stays where it was,
+    ' and 80 x 15 at 135 degrees takes 67.2 each way.
+    <Fact>
+    Public Sub RotatedBoxIsMeasuredByItsBoundingBox()
+        File.WriteAllText(doc, File.ReadAllText(doc).Replace("<FigID>2</FigID>", "<FigID>2</FigID><FigRotate>180</FigRotate>"))
+        Assert.Equal(100, Run("/i:" & doc))
+        Assert.Contains("[BoxDef_1_1_2]" & vbLf & "BOX名=見出し" & vbLf & "FigID=2" & vbLf & "FigName=" & vbLf & "タイプ=テキスト" & vbLf &
+                        "相対位置横=5" & vbLf & "相対位置縦=5" & vbLf & "BOX幅=80" & vbLf & "BOX高=15" & vbLf, Bxp("sample.bxp"))
+        File.WriteAllText(doc, File.ReadAllText(doc).Replace("<FigRotate>180<", "<FigRotate>135<"))
+        Assert.Equal(100, Run("/i:" & doc, "/ne"))
+        Assert.Contains("BOX幅=67.175", Bxp("sample.bxp"))
+        Assert.Contains("BOX高=67.175", Bxp("sample.bxp"))
+    End Sub
+
+    ' A work file or parameter file that cannot be written ends with 101.
+    <Fact>
+    Public Sub UnwritableFilesEndWith101()
+        Using g = New Gui("make_lbox_para.exe", "/i:" & doc, "/l:" & Path.Combine(dir, "log.txt"), "/w:" & Path.Combine(dir, "missing") & "/")
+            Assert.Equal(101, g.ExitCode())
+        End Using
+        Assert.False(File.Exists(Path.Combine(dir, "sample.bxp")))
+        Assert.Equal(101, Run("/i:" & doc, "/o:" & Path.Combine(dir, "missing", "out.bxp")))
+    End Sub
+
     <Fact>
     Public Sub NoArgumentsOrNoDocumentEndWith101()
         Assert.Equal(101, Run())
