@@ -33,6 +33,11 @@ Public Class BoxLayoutTests
         Return File.ReadAllText(Path.Combine(dir, "WrkMyScript.txt"), Gui.Sjis)
     End Function
 
+    ' The script line that follows the comment line of the box 見出し.
+    Private Shared Function HeadingLine(dir As String) As String
+        Return Script(dir).Split({vbCrLf}, StringSplitOptions.None).SkipWhile(Function(l) Not l.Contains("Box名:見出し")).ElementAt(1)
+    End Function
+
     ' The cells and boxes of the tagged text become areas and page lines of the script, their text
     ' goes to box files, the body text is imported, and the saved output keeps what the script ran.
     <Fact>
@@ -105,7 +110,7 @@ Public Class BoxLayoutTests
     Public Sub TagValuesAreEvaluatedAndClamped()
         Dim dir = Folder(Sample(), "<""LBox"">コマ名=A1", "<""LBox"">BOX名=見出し 幅=(100-20)/2 文字幅=0.1 文字高=abc", "見出し")
         Assert.Equal(100, Run(dir, Parameters(dir)))
-        Dim line = Script(dir).Split({vbCrLf}, StringSplitOptions.None).SkipWhile(Function(l) Not l.Contains("Box名:見出し")).ElementAt(1)
+        Dim line = HeadingLine(dir)
         Dim fields = line.Split(ChrW(9))
         Assert.Equal({"T", "1", "400000", "150000"}, fields.Take(4))
         Assert.Equal({"2500", "2500"}, fields.Skip(22).Take(2))
@@ -116,7 +121,7 @@ Public Class BoxLayoutTests
     Public Sub QuotedValuesKeepTheirSpaces()
         Dim dir = Folder(Sample(), "<""LBox"">コマ名=A1", "<""LBox"">BOX名=見出し 書体名=""A B"" 組版モード名=""C D""", "見出し")
         Assert.Equal(100, Run(dir, Parameters(dir)))
-        Dim line = Script(dir).Split({vbCrLf}, StringSplitOptions.None).SkipWhile(Function(l) Not l.Contains("Box名:見出し")).ElementAt(1)
+        Dim line = HeadingLine(dir)
         Assert.Contains(vbTab & """A B""" & vbTab, line)
         Assert.EndsWith(vbTab & """C D""", line)
     End Sub
@@ -126,7 +131,7 @@ Public Class BoxLayoutTests
     Public Sub RotatedBoxTakesItsBoundingBox()
         Dim dir = Folder(Sample(), "<""LBox"">コマ名=A1", "<""LBox"">BOX名=見出し 幅=40 高さ=15 回転角度=45", "見出し")
         Assert.Equal(100, Run(dir, Parameters(dir)))
-        Dim line = Script(dir).Split({vbCrLf}, StringSplitOptions.None).SkipWhile(Function(l) Not l.Contains("Box名:見出し")).ElementAt(1)
+        Dim line = HeadingLine(dir)
         Assert.Equal({"388909", "388909"}, line.Split(ChrW(9)).Skip(2).Take(2))
     End Sub
 
