@@ -263,14 +263,11 @@ namespace DialogForB2exPlusTool
             int StrLen = 0;
             int SPt = 0;
 
-            string functionReturnValue = null;
-
             // A missing file gives "" for every key, and the callers then fall back to their
             // defaults.
             if (!(Microsoft.VisualBasic.FileIO.FileSystem.FileExists(FilePath)))
             {
-                functionReturnValue = "";
-                return functionReturnValue;
+                return "";
             }
 
             Category = 0;
@@ -368,9 +365,7 @@ namespace DialogForB2exPlusTool
                 }
             }
 
-            functionReturnValue = Buffer;
-
-            return functionReturnValue;
+            return Buffer;
         }
 
         private void InitSection()
