@@ -23,7 +23,7 @@ namespace WindowsApplication1
 
         public Form1()
         {
-            this.Shown += this.FormLoad;
+            this.Shown += this.FormShown;
             this.FormClosing += this.Form1_FormClosing;
             this.InitializeComponent();
         }
@@ -86,7 +86,7 @@ namespace WindowsApplication1
         }
 
         // Form起動時処理 (Shown: the window is on screen before the loop starts)
-        private void FormLoad(object sender, EventArgs e)
+        private void FormShown(object sender, EventArgs e)
         {
             string[] args = System.Environment.GetCommandLineArgs();
             // UBound gives the last index, so fewer than 5 entries (program path plus four
