@@ -40,8 +40,8 @@ Module Module1
     Private G_gen_level As Short = 2, _
             G_param_file As String = "", _
             G_section As String = "",
-            G_KomaBoarder As String = "", _
-            G_BoxBoarder As String = "", _
+            G_KomaBorder As String = "", _
+            G_BoxBorder As String = "", _
             G_log_file As String = "", _
             G_return_value_file As String = "", _
             G_tag_out As String = "<""LBox"">", _
@@ -173,10 +173,10 @@ Module Module1
                     G_section = F_GetName(G_Arg(G_i))
 
                 Case "/k:"
-                    G_KomaBoarder = F_GetName(G_Arg(G_i))
+                    G_KomaBorder = F_GetName(G_Arg(G_i))
 
                 Case "/b:"
-                    G_BoxBoarder = F_GetName(G_Arg(G_i))
+                    G_BoxBorder = F_GetName(G_Arg(G_i))
 
                 Case "/l:"
                     G_log_file = F_GetName(G_Arg(G_i))
@@ -555,12 +555,12 @@ Module Module1
 
         ' The path is quoted so that one with spaces stays a single argument.
         G_out_mss = """" & G_out_mss & """"
-        Dim exePass As String
-        exePass = G_BaseFolder & "\MXP.exe"
-        F_LogOut("５．プロセススタート（" & exePass & " " & G_out_mss & "）")
+        Dim exePath As String
+        exePath = G_BaseFolder & "\MXP.exe"
+        F_LogOut("５．プロセススタート（" & exePath & " " & G_out_mss & "）")
         ' Process.Start does not wait, so the exit code 100 below reflects only generating the
         ' file, not the tool's run.
-        Process.Start(exePass, G_out_mss)
+        Process.Start(exePath, G_out_mss)
 
 
         F_LogOut("★★★ コマ割り用MSS自動生成　正常終了 ★★★")
@@ -638,7 +638,7 @@ Module Module1
             End If
         End If
 
-        Dim G_Retumei As String
+        Dim G_TextLine As String
         ' Initial text is stored as one line and bypasses both the level filter and the
         ' G_tag_out prefix.
         If InStr(G_Line, "テキスト初期値=") = 1 Then
@@ -649,29 +649,29 @@ Module Module1
             ' "￥ｎ" marks line breaks inside the value.
             G_seg_array = Split(G_Line, "￥ｎ")
             G_Line = ""
-            For Each G_Retumei In G_seg_array
+            For Each G_TextLine In G_seg_array
 
                 ' Lines that begin with the default tag are dropped.
-                If InStr(G_Retumei, "<""LBox"">") <> 1 Then
+                If InStr(G_TextLine, "<""LBox"">") <> 1 Then
                     ' Both tag rewrites look for half-width < and ", so they must run before
                     ' the escaping below.
-                    G_Retumei = F_Search_Replace_Retumei(G_Retumei)
-                    G_Retumei = F_Replace_Retumei(G_Retumei)
+                    G_TextLine = F_Search_Replace_Retumei(G_TextLine)
+                    G_TextLine = F_Replace_Retumei(G_TextLine)
                     ' Order matters. ￥ is doubled first so that escapes added later are not
                     ' doubled; existing full-width ＜＞”＆ then get a ￥; only after that are
                     ' half-width <>"& made full-width without escape. Example: a<b＜c becomes
                     ' a＜b￥＜c.
-                    G_Retumei = Replace(G_Retumei, "￥", "￥￥")
-                    G_Retumei = Replace(G_Retumei, "＜", "￥＜")
-                    G_Retumei = Replace(G_Retumei, "＞", "￥＞")
+                    G_TextLine = Replace(G_TextLine, "￥", "￥￥")
+                    G_TextLine = Replace(G_TextLine, "＜", "￥＜")
+                    G_TextLine = Replace(G_TextLine, "＞", "￥＞")
                     G_tmpquart = "￥" & LDblQuart
-                    G_Retumei = Replace(G_Retumei, LDblQuart, G_tmpquart)
-                    G_Retumei = Replace(G_Retumei, "＆", "￥＆")
-                    G_Retumei = Replace(G_Retumei, "<", "＜")
-                    G_Retumei = Replace(G_Retumei, ">", "＞")
-                    G_Retumei = Replace(G_Retumei, """", LDblQuart)
-                    G_Retumei = Replace(G_Retumei, "&", "＆")
-                    G_Line = G_Line & G_Retumei & "￥ｎ"
+                    G_TextLine = Replace(G_TextLine, LDblQuart, G_tmpquart)
+                    G_TextLine = Replace(G_TextLine, "＆", "￥＆")
+                    G_TextLine = Replace(G_TextLine, "<", "＜")
+                    G_TextLine = Replace(G_TextLine, ">", "＞")
+                    G_TextLine = Replace(G_TextLine, """", LDblQuart)
+                    G_TextLine = Replace(G_TextLine, "&", "＆")
+                    G_Line = G_Line & G_TextLine & "￥ｎ"
                 End If              'その行がタグ行であれば無視
             Next
 
@@ -712,12 +712,12 @@ Module Module1
 
             ' With /k:, the frame border text goes on its own line before the tag and the コマ名
             ' line. /b: below does the same for BOX名, indented by a full-width space.
-            If G_seg_array(CA_KomaName) = "コマ名" And G_KomaBoarder <> "" Then
-                G_Line = G_KomaBoarder & "￥ｎ" & G_tag_out & G_Line
+            If G_seg_array(CA_KomaName) = "コマ名" And G_KomaBorder <> "" Then
+                G_Line = G_KomaBorder & "￥ｎ" & G_tag_out & G_Line
             End If
 
-            If G_seg_array(CA_KomaName) = "BOX名" And G_BoxBoarder <> "" Then
-                G_Line = "　" & G_BoxBoarder & "￥ｎ" & G_tag_out & G_Line
+            If G_seg_array(CA_KomaName) = "BOX名" And G_BoxBorder <> "" Then
+                G_Line = "　" & G_BoxBorder & "￥ｎ" & G_tag_out & G_Line
             End If
 
             ' Every stored entry here ends with "￥ｎ".
@@ -965,7 +965,7 @@ Module Module1
         Dim G_i
         Dim G_j As Integer, G_k As Integer
         Dim i As Integer
-        Dim G_tyouchoku As String
+        Dim G_dst_text As String
 
         Dim G_tag_char1 As String = "<C ", G_tag_char1_len As Integer = Len(G_tag_char1)
         Dim G_tag_char2 As String = ">", G_tag_char2_len As Integer = Len(G_tag_char2)
@@ -974,15 +974,15 @@ Module Module1
         Dim G_tag_char5 As String = "xF=""", G_tag_char5_len As Integer = Len(G_tag_char5)
         Dim G_tag_char6 As String = """", G_tag_char6_len As Integer = Len(G_tag_char6)
 
-        Dim G_Koutei As Long
-        Dim G_AllKomaID(2, 0) As String
-        ReDim G_AllKomaID(2, 0)
-        G_Koutei = 0
-        ' Row 0 is a header; pairs start at row 1, matching Rikai_subarri.
-        G_AllKomaID(0, G_Koutei) = "SearchStr"
-        G_AllKomaID(1, G_Koutei) = "ReplaceStr"
+        Dim G_PairCnt As Long
+        Dim G_SearchReplace(2, 0) As String
+        ReDim G_SearchReplace(2, 0)
+        G_PairCnt = 0
+        ' Row 0 is a header; pairs start at row 1, matching C_FirstPair.
+        G_SearchReplace(0, G_PairCnt) = "SearchStr"
+        G_SearchReplace(1, G_PairCnt) = "ReplaceStr"
 
-        G_tyouchoku = ""
+        G_dst_text = ""
         G_i = 1
 
         Do While G_i <= Len(A_Text)
@@ -1039,10 +1039,10 @@ Module Module1
                 Dim G_rt_data As String
                 G_rt_data = Mid(G_Xstr, G_xf_start, G_xf_end - G_xf_start)         '#####ReplaceStr#####
 
-                G_Koutei = G_Koutei + 1
-                ReDim Preserve G_AllKomaID(2, G_Koutei)
-                G_AllKomaID(0, G_Koutei) = G_lt_data
-                G_AllKomaID(1, G_Koutei) = "<C xF=""" & G_rt_data & """/>"
+                G_PairCnt = G_PairCnt + 1
+                ReDim Preserve G_SearchReplace(2, G_PairCnt)
+                G_SearchReplace(0, G_PairCnt) = G_lt_data
+                G_SearchReplace(1, G_PairCnt) = "<C xF=""" & G_rt_data & """/>"
 
                 G_inner_match = G_inner_match + 1
                 ' The scan continues past the later closing quote so the next pair starts
@@ -1055,26 +1055,26 @@ Module Module1
             Loop
 
             If G_inner_match > 0 Then
-                G_tyouchoku = G_tyouchoku & Mid(A_Text, G_i, G_j - G_i)
+                G_dst_text = G_dst_text & Mid(A_Text, G_i, G_j - G_i)
             Else
-                G_tyouchoku = G_tyouchoku & Mid(A_Text, G_i, G_k + G_tag_char2_len - G_i)              ':内部にマッチ文字列なし
+                G_dst_text = G_dst_text & Mid(A_Text, G_i, G_k + G_tag_char2_len - G_i)              ':内部にマッチ文字列なし
             End If
             G_i = G_k + G_tag_char2_len
         Loop
 
         If G_i <= Len(A_Text) Then
-            G_tyouchoku = G_tyouchoku & Mid(A_Text, G_i)
+            G_dst_text = G_dst_text & Mid(A_Text, G_i)
         End If
 
-        Const Rikai_subarri = 1
+        Const C_FirstPair = 1
 
         ' Replacements run in tag order, so a later search text can also match inside field
         ' tags inserted earlier.
-        For i = Rikai_subarri To UBound(G_AllKomaID, 2)
-            G_tyouchoku = Replace(G_tyouchoku, G_AllKomaID(0, i), G_AllKomaID(1, i))
+        For i = C_FirstPair To UBound(G_SearchReplace, 2)
+            G_dst_text = Replace(G_dst_text, G_SearchReplace(0, i), G_SearchReplace(1, i))
         Next
 
-        F_Search_Replace_Retumei = G_tyouchoku
+        F_Search_Replace_Retumei = G_dst_text
     End Function
 
     ''' <summary>
