@@ -235,14 +235,14 @@ Public Class Form1
     Private Function Get_INI_String_2(ByVal FilePath As String, ByVal KeyWord As String, ByVal CategoryWord As String)
         Dim Current_Location As Integer
         Dim inbuf As String
-        Dim tmp_tmptmp As String
+        Dim FirstChar As String
         Dim Current_Start As Integer
         Dim Str_Location As Integer
         Dim Str_Length As Integer
         Dim Ret_Str As String
 
         Ret_Str = ""
-        tmp_tmptmp = ""
+        FirstChar = ""
 
         'ファイルの存在をチェックする
         If My.Computer.FileSystem.FileExists(FilePath) = False Then
@@ -259,8 +259,8 @@ Public Class Form1
 
             ' Only the first character decides a comment line; an empty line gives "" and falls
             ' through harmlessly.
-            tmp_tmptmp = Mid(inbuf, 1, 1)
-            If tmp_tmptmp = ";" Or tmp_tmptmp = "#" Or tmp_tmptmp = "'" Or tmp_tmptmp = "$" Or tmp_tmptmp = "%" Or tmp_tmptmp = "&" Then
+            FirstChar = Mid(inbuf, 1, 1)
+            If FirstChar = ";" Or FirstChar = "#" Or FirstChar = "'" Or FirstChar = "$" Or FirstChar = "%" Or FirstChar = "&" Then
                 '　　コメント行は処理なし
             Else
                 '　　指定されたカテゴリの始まりか？
@@ -275,7 +275,7 @@ Public Class Form1
                         End If
                     ElseIf Current_Location = 1 Then
                         '指定されたカテゴリの最後です
-                        GoTo step_5
+                        GoTo EndOfSearch
                     End If
                 Else
                     '　　指定されたカテゴリ内の行でキーワードを含んでいればその右辺値を得る
@@ -314,10 +314,10 @@ Public Class Form1
 
                                     ' A key with nothing but spaces after "=", e.g. "Code=" (5 - 5
                                     ' - 1 + 1 = 0), returns "".
-                                    If Str_Length <= 0 Then GoTo step_5
+                                    If Str_Length <= 0 Then GoTo EndOfSearch
                                     Ret_Str = Mid(inbuf, Current_Start + Str_Location, Str_Length)
 
-                                    GoTo step_5
+                                    GoTo EndOfSearch
                                 End If
                             End If
                         End If
@@ -325,7 +325,7 @@ Public Class Form1
                 End If
             End If
         End While
-step_5:
+EndOfSearch:
         reader.Close()
         Get_INI_String_2 = Ret_Str
     End Function
