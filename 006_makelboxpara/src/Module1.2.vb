@@ -15,25 +15,25 @@ Partial Module Module1
 		Dim GridKyori_H As Object
 		Dim GridKyori_W As Object
 		Dim i As Long
-		Dim D_date As Object
+		Dim Item_suu As Object
 		Dim KomaNo As Object
 		Dim Koma_suu As Object
 		Dim B_suu As Object
-		Dim FYUJI_Index As Object
+		Dim Fig_Index As Object
 		Dim wk_StartP As Object = ""
 		Dim Current_Section As Object
-		Dim Pno_F_shape As Object
+		Dim Pno_Offset As Object
 		Dim S_work As Object
 		Dim A_date As Date
 		Dim GridNo As Object
 		Dim Fy_i As Object
 		Dim Fy_j As Object
 		Dim Row_ As Object
-		Dim FYUJI_Start As Object
+		Dim Fig_Start As Object
 		Dim M_date As String
 		Dim SS_ As Object
 		Dim Ret As Object
-		Dim Auto_O_Smart As Object
+		Dim WshShell As Object
 		Dim SectionName As Object
 		Dim F As Object
 		Dim S_PageBangou As Object
@@ -43,16 +43,16 @@ Partial Module Module1
 		Dim SaveRet As Object
 		Dim FigName As Object
 		Dim S_Text As Object
-		Dim GazouDarui As Object
+		Dim S_BoxID As Object
 		Dim GridKomaID_ As Object
 		Dim wk_ImageFileName As Object
 		Dim pt As Object
 		Dim S_Koma As Object
 		Dim KomaID_wk As Object
-		Dim AA As Object
-		Dim BB As Object
-		Dim HandouroX1 As Object
-		Dim HandouroY1 As Object
+		Dim Max_Bottom As Object
+		Dim Max_Right As Object
+		Dim StartPosX As Object
+		Dim StartPosY As Object
 		Dim S_KomaID As Object
 
 		'=====  処理開始  ==========================================================
@@ -62,26 +62,26 @@ Partial Module Module1
 		' Figures are stored as columns and start at index 1, so column 0 stays an empty row that
 		' the "previous row" comparisons below rely on. Only the last dimension can grow under
 		' ReDim Preserve, which is why figures are the second index.
-		ReDim G_FigureArray(72, 1)
-		FYUJI_Index = 0
-		FYUJI_Start = 1
-		ReDim G_LastFigure(72, 1)
+		ReDim G_FigureArray(C_Item_suu, 1)
+		Fig_Index = 0
+		Fig_Start = 1
+		ReDim G_LastFigure(C_Item_suu, 1)
 
 		' The item count must match C_Item_suu, because the work file writes columns 0 to
 		' C_Item_suu for every figure.
-		D_date = F_SetArrayNumber()
-		If C_Item_suu <> D_date Then
-			Call F_msg_quit("Figure情報配列番号(" & D_date & ")エラー。異常終了。")
+		Item_suu = F_SetArrayNumber()
+		If C_Item_suu <> Item_suu Then
+			Call F_msg_quit("Figure情報配列番号(" & Item_suu & ")エラー。異常終了。")
 		End If
 
-		ReDim G_KomaAreaArray(6, 1)
+		ReDim G_KomaAreaArray(KomaFld, 1)
 
 		' IDs are wrapped in ● on both sides so the InStr test on G_InvalidKoma matches whole IDs,
 		' not parts of longer ones.
 		G_GridKoma = "●先頭格子●格子基本サイズ●基本格子サイズ●"
 		G_InvalidKoma = G_GridKoma
 
-		Auto_O_Smart = CreateObject("WScript.Shell")
+		WshShell = CreateObject("WScript.Shell")
 		G_fso = CreateObject("Scripting.FileSystemObject")
 		If G_Arg.Length <= 0 Then
 			Call S_MsgStartUp_Quit()
@@ -220,7 +220,7 @@ Partial Module Module1
 			' Generation is skipped only when the file name, creation date and size all match the
 			' previous header and its BXP version is not older. The skip exits with the same code
 			' as success.
-			If (S_work(0) <> SS_(0)) Or (S_work(1) <> SS_(1)) Or (S_work(2) <> SS_(2)) Or (CDbl(S_work(3)) < CDbl(G_BXP_Ver)) Then
+			If (S_work(C_FileName) <> SS_(C_FileName)) Or (S_work(C_CreatedDate) <> SS_(C_CreatedDate)) Or (S_work(C_FileSize) <> SS_(C_FileSize)) Or (CDbl(S_work(C_Ver)) < CDbl(G_BXP_Ver)) Then
 				G_Modify = False
 			Else
 				Call F_LogOut("★ コマ定義ファイルの内容が前回と同じため、処理省略 ★")
@@ -236,7 +236,7 @@ Partial Module Module1
 		ExecuteStr = F_EncWquot(G_ExeGetB2Ver) & " " & F_EncWquot(G_in_b2_file) & " /V"
 		Call F_LogOut("ExecuteStr = " & ExecuteStr)
 		' /V出力
-		G_B2DocVer = Auto_O_Smart.Run(ExecuteStr, 0, True) * 10
+		G_B2DocVer = WshShell.Run(ExecuteStr, 0, True) * 10
 		Call F_LogOut("入力文書のバージョン = " & G_B2DocVer)
 
 		B_suu = 5
@@ -327,21 +327,21 @@ Partial Module Module1
 		'================================================================
 		Call F_LogOut("４．▼該当セクションの先頭ページから最終ページまでPage処理")
 
-		Pno_F_shape = 0
+		Pno_Offset = 0
 		Koma_suu = 0
 		Current_Section = ""
 
 		For Pno = 1 To G_Pages_suu
 			SectionName = G_B2Doc.PageStructure.GetSection(Pno)
-			' Each page outside the wanted section moves Pno_F_shape to itself, so S_PageBangou
+			' Each page outside the wanted section moves Pno_Offset to itself, so S_PageBangou
 			' restarts at 1 on the next matching page. Example: section pages begin at 4, so page
 			' 3 sets 3 and page 4 gives 1. With no section filter, S_PageBangou equals Pno.
 			If (SectionName <> G_section) And (G_section <> "") Then
 
-				Pno_F_shape = Pno
+				Pno_Offset = Pno
 			Else
 
-				S_PageBangou = Pno - Pno_F_shape
+				S_PageBangou = Pno - Pno_Offset
 				If S_PageBangou = 1 Then
 
 					' Master data is read only on the first page of each matching run. If several
@@ -357,12 +357,12 @@ Partial Module Module1
 								G_FontName = .FontName '' Font種
 								' The print area is the page minus the master margins, e.g. PageH
 								' 2970, Top 200, Bottom 150 gives 2620.
-								G_HanduraH = G_PageH - .Top - .Bottom
-								G_HanduraW = G_PageW - .Left - .Right
-								G_HanduraX = .Left
-								G_HanduraY = .Top
-								G_HanduraXe = G_PageW - .Right
-								G_HanduraYe = G_PageH - .Bottom
+								G_HanmenH = G_PageH - .Top - .Bottom
+								G_HanmenW = G_PageW - .Left - .Right
+								G_HanmenX = .Left
+								G_HanmenY = .Top
+								G_HanmenXe = G_PageW - .Right
+								G_HanmenYe = G_PageH - .Bottom
 
 								InfoGetOK_Flg = True
 							End If
@@ -380,35 +380,35 @@ Partial Module Module1
 					'Figure情報取得ループ
 					For F = 0 To .Figures.Count - 1
 
-						FYUJI_Index = FYUJI_Index + 1
-						ReDim Preserve G_FigureArray(72, FYUJI_Index)
+						Fig_Index = Fig_Index + 1
+						ReDim Preserve G_FigureArray(C_Item_suu, Fig_Index)
 
-						SaveRet = F_SaveFigure(FYUJI_Index, .Figures(0 + F))
+						SaveRet = F_SaveFigure(Fig_Index, .Figures(0 + F))
 
 						FigName = F_GetFigName(G_appMCB2, G_B2Doc, (0 + Pno), (0 + F))
-						G_FigureArray(AN_FigName, FYUJI_Index) = FigName
-						G_FigureArray(AN_PageNo, FYUJI_Index) = S_PageBangou
+						G_FigureArray(AN_FigName, Fig_Index) = FigName
+						G_FigureArray(AN_PageNo, Fig_Index) = S_PageBangou
 
 						If .Figures.Item(0 + F).FigType = 1 Then
 							S_Text = F_GetText(.Figures(0 + F))
-							G_FigureArray(AN_Text, FYUJI_Index) = S_Text
+							G_FigureArray(AN_Text, Fig_Index) = S_Text
 							' A text frame that carries a cell ID defines a cell area. Width is
 							' Right - Left, e.g. 100 to 400 gives 300.
 							GridKomaID_ = F_SearchKomaID(S_Text, FigName)
 							If GridKomaID_ <> "" Then
 
-								GridKomaID_ = F_RenameIfSame(GridKomaID_, FYUJI_Index)
-								G_FigureArray(AN_KomaID, FYUJI_Index) = GridKomaID_
+								GridKomaID_ = F_RenameIfSame(GridKomaID_, Fig_Index)
+								G_FigureArray(AN_KomaID, Fig_Index) = GridKomaID_
 
-								ReDim Preserve G_KomaAreaArray(6, Koma_suu + 1)
+								ReDim Preserve G_KomaAreaArray(KomaFld, Koma_suu + 1)
 
-								G_KomaAreaArray(0, Koma_suu) = G_FigureArray(AN_KomaID, FYUJI_Index)
-								G_KomaAreaArray(1, Koma_suu) = G_FigureArray(AN_Left, FYUJI_Index)
-								G_KomaAreaArray(2, Koma_suu) = G_FigureArray(AN_Top, FYUJI_Index)
-								G_KomaAreaArray(3, Koma_suu) = G_FigureArray(AN_Right, FYUJI_Index) - G_FigureArray(AN_Left, FYUJI_Index)
-								G_KomaAreaArray(4, Koma_suu) = G_FigureArray(AN_Bottom, FYUJI_Index) - G_FigureArray(AN_Top, FYUJI_Index)
-								G_KomaAreaArray(5, Koma_suu) = G_FigureArray(AN_PageNo, FYUJI_Index)
-								G_KomaAreaArray(6, Koma_suu) = G_FigureArray(AN_CompDir, FYUJI_Index)
+								G_KomaAreaArray(KomaID, Koma_suu) = G_FigureArray(AN_KomaID, Fig_Index)
+								G_KomaAreaArray(KomaX0, Koma_suu) = G_FigureArray(AN_Left, Fig_Index)
+								G_KomaAreaArray(KomaY0, Koma_suu) = G_FigureArray(AN_Top, Fig_Index)
+								G_KomaAreaArray(KomaW, Koma_suu) = G_FigureArray(AN_Right, Fig_Index) - G_FigureArray(AN_Left, Fig_Index)
+								G_KomaAreaArray(KomaH, Koma_suu) = G_FigureArray(AN_Bottom, Fig_Index) - G_FigureArray(AN_Top, Fig_Index)
+								G_KomaAreaArray(KomaP, Koma_suu) = G_FigureArray(AN_PageNo, Fig_Index)
+								G_KomaAreaArray(KomaPDir, Koma_suu) = G_FigureArray(AN_CompDir, Fig_Index)
 								Koma_suu = Koma_suu + 1
 
 								' Section names are joined with "｜" each time a cell's section
@@ -421,19 +421,19 @@ Partial Module Module1
 								Current_Section = SectionName
 							End If
 
-							GazouDarui = F_SearchBoxID(S_Text)
-							If GazouDarui <> "" Then
-								G_FigureArray(AN_BoxID, FYUJI_Index) = GazouDarui
+							S_BoxID = F_SearchBoxID(S_Text)
+							If S_BoxID <> "" Then
+								G_FigureArray(AN_BoxID, Fig_Index) = S_BoxID
 							End If
 						Else
 							If .Figures.Item(0 + F).FigType = 2 And FigName = "" Then
 
 								wk_ImageFileName = F_GetFileName(.Figures.Item(0 + F).ImportImageFilePath)
-								G_FigureArray(AN_BoxID, FYUJI_Index) = wk_ImageFileName
+								G_FigureArray(AN_BoxID, Fig_Index) = wk_ImageFileName
 							End If
 						End If
 
-						If G_FigureArray(AN_BoxID, FYUJI_Index) = "" Then
+						If G_FigureArray(AN_BoxID, Fig_Index) = "" Then
 							If FigName <> "" Then
 								' Strips a leading "コマ名=" and a trailing "(列名=…)", e.g.
 								' "コマ名=A1(列名=x)" becomes "A1". Unnamed figures fall back to FigID.
@@ -446,29 +446,29 @@ Partial Module Module1
 								If pt > 1 And Right(FigName, 1) = ")" Then
 									FigName = Left(FigName, pt - 1)
 								End If
-								G_FigureArray(AN_BoxID, FYUJI_Index) = FigName
+								G_FigureArray(AN_BoxID, Fig_Index) = FigName
 
 							Else
-								G_FigureArray(AN_BoxID, FYUJI_Index) = .Figures.Item(0 + F).FigID
+								G_FigureArray(AN_BoxID, Fig_Index) = .Figures.Item(0 + F).FigID
 							End If
 						End If
 					Next F
 
 					' Without /s:, the section of the first page that has figures becomes the
 					' filter for all later pages.
-					If G_section = "" And FYUJI_Index > 0 Then
+					If G_section = "" And Fig_Index > 0 Then
 						G_section = SectionName
 					End If
 
-					' FYUJI_Start stays 1, so every page pass rescans all figures so far. The
+					' Fig_Start stays 1, so every page pass rescans all figures so far. The
 					' page-number test limits assignment to the current page, and only figures
 					' without a cell ID inherit one.
-					For Fy_i = FYUJI_Start To FYUJI_Index
+					For Fy_i = Fig_Start To Fig_Index
 
 						S_Koma = G_FigureArray(AN_KomaID, (0 + Fy_i))
 						If S_Koma <> "" Then
 
-							For Fy_j = FYUJI_Start To FYUJI_Index
+							For Fy_j = Fig_Start To Fig_Index
 								If (G_FigureArray(AN_PageNo, (0 + Fy_i)) = G_FigureArray(AN_PageNo, (0 + Fy_j))) And (G_FigureArray(AN_KomaID, (0 + Fy_j)) = "") Then
 									If F_In_Range((0 + Fy_i), (0 + Fy_j)) = True Then
 										G_FigureArray(AN_KomaID, (0 + Fy_j)) = S_Koma
@@ -486,7 +486,7 @@ Partial Module Module1
 
 		Call F_LogOut("未定義コマIDと未登録コマ領域の検索＆保存")
 
-		For Fy_i = FYUJI_Start To FYUJI_Index
+		For Fy_i = Fig_Start To Fig_Index
 			If G_FigureArray(AN_KomaID, (0 + Fy_i)) = "" Then
 				KomaID_wk = "0000" & G_FigureArray(AN_PageNo, (0 + Fy_i))
 				' Unassigned figures get "P" plus a four-digit page number, e.g. page 7 becomes
@@ -499,30 +499,30 @@ Partial Module Module1
 
 					If F_StoredKomaArea(G_FigureArray(AN_KomaID, Fy_i), Koma_suu) = False Then
 
-						AA = G_FigureArray(AN_Bottom, (0 + Fy_i))
-						BB = G_FigureArray(AN_Right, (0 + Fy_i))
+						Max_Bottom = G_FigureArray(AN_Bottom, (0 + Fy_i))
+						Max_Right = G_FigureArray(AN_Right, (0 + Fy_i))
 
-						For Fy_j = (0 + Fy_i) + 1 To FYUJI_Index
+						For Fy_j = (0 + Fy_i) + 1 To Fig_Index
 							If (G_FigureArray(AN_PageNo, (0 + Fy_i)) = G_FigureArray(AN_PageNo, (0 + Fy_j))) And (G_FigureArray(AN_KomaID, (0 + Fy_j)) = "") Then
-								If G_FigureArray(AN_Bottom, (0 + Fy_j)) > AA Then
-									AA = G_FigureArray(AN_Bottom, (0 + Fy_j))
+								If G_FigureArray(AN_Bottom, (0 + Fy_j)) > Max_Bottom Then
+									Max_Bottom = G_FigureArray(AN_Bottom, (0 + Fy_j))
 								End If
 
-								If G_FigureArray(AN_Right, (0 + Fy_j)) > BB Then
-									BB = G_FigureArray(AN_Right, (0 + Fy_j))
+								If G_FigureArray(AN_Right, (0 + Fy_j)) > Max_Right Then
+									Max_Right = G_FigureArray(AN_Right, (0 + Fy_j))
 								End If
 							End If
 						Next Fy_j
 
-						ReDim Preserve G_KomaAreaArray(6, Koma_suu + 1)
+						ReDim Preserve G_KomaAreaArray(KomaFld, Koma_suu + 1)
 
-						G_KomaAreaArray(0, Koma_suu) = G_FigureArray(AN_KomaID, (0 + Fy_i))
-						G_KomaAreaArray(1, Koma_suu) = G_HanduraX
-						G_KomaAreaArray(2, Koma_suu) = G_HanduraY
-						G_KomaAreaArray(3, Koma_suu) = BB - G_HanduraX
-						G_KomaAreaArray(4, Koma_suu) = AA - G_HanduraY
-						G_KomaAreaArray(5, Koma_suu) = G_FigureArray(AN_PageNo, (0 + Fy_i))
-						G_KomaAreaArray(6, Koma_suu) = G_FigureArray(AN_CompDir, (0 + Fy_i))
+						G_KomaAreaArray(KomaID, Koma_suu) = G_FigureArray(AN_KomaID, (0 + Fy_i))
+						G_KomaAreaArray(KomaX0, Koma_suu) = G_HanmenX
+						G_KomaAreaArray(KomaY0, Koma_suu) = G_HanmenY
+						G_KomaAreaArray(KomaW, Koma_suu) = Max_Right - G_HanmenX
+						G_KomaAreaArray(KomaH, Koma_suu) = Max_Bottom - G_HanmenY
+						G_KomaAreaArray(KomaP, Koma_suu) = G_FigureArray(AN_PageNo, (0 + Fy_i))
+						G_KomaAreaArray(KomaPDir, Koma_suu) = G_FigureArray(AN_CompDir, (0 + Fy_i))
 						Koma_suu = Koma_suu + 1
 
 					End If
@@ -559,7 +559,7 @@ Partial Module Module1
 		' ------------------
 		' ------------ コマクイック
 		' ------------------
-		Call QSort_FigureArray(FYUJI_Index)
+		Call QSort_FigureArray(Fig_Index)
 
 		' Without an ini file, direction comes from the master's composition direction, the start
 		' is the print-area origin and spacing is zero.
@@ -570,19 +570,19 @@ Partial Module Module1
 				G_CS_DirectType = 2
 			End If
 
-			G_CS_StartPosX = G_HanduraX
-			G_CS_StartPosY = G_HanduraY
+			G_CS_StartPosX = G_HanmenX
+			G_CS_StartPosY = G_HanmenY
 			G_CS_SpaceW = 0
 			G_CS_SpaceH = 0
 		End If
 
 		' Save Array to text file
 		Call F_LogOut("中間ファイルの出力")
-		' OpenTextFile arguments: 2 = for writing, True = create if missing, -1 = Unicode.
-		Ret = G_fso.OpenTextFile(G_BoxTextWork, 2, True, -1)
+		' True creates the file if missing.
+		Ret = G_fso.OpenTextFile(G_BoxTextWork, ForWriting, True, C_Unicode)
 
 		' Row 0 is written as well. Columns are tab-separated and the last column ends the line.
-		For Row_ = 0 To FYUJI_Index
+		For Row_ = 0 To Fig_Index
 			For Col_ = 0 To C_Item_suu
 				If Col_ < C_Item_suu Then
 
@@ -597,13 +597,13 @@ Partial Module Module1
 		Ret.Write("コマID" & vbTab & "Ｘ０" & vbTab & "Ｙ０" & vbTab & "幅" & vbTab & "高さ" & vbTab & "頁" & vbTab & "組方向" & vbNewLine)
 
 		For Row_ = 0 To Koma_suu - 1
-			Ret.Write(G_KomaAreaArray(0, (0 + Row_)) & vbTab)
-			Ret.Write(G_KomaAreaArray(1, (0 + Row_)) & vbTab)
-			Ret.Write(G_KomaAreaArray(2, (0 + Row_)) & vbTab)
-			Ret.Write(G_KomaAreaArray(3, (0 + Row_)) & vbTab)
-			Ret.Write(G_KomaAreaArray(4, (0 + Row_)) & vbTab)
-			Ret.Write(G_KomaAreaArray(5, (0 + Row_)) & vbTab)
-			Ret.Write(G_KomaAreaArray(6, (0 + Row_)) & vbNewLine)
+			Ret.Write(G_KomaAreaArray(KomaID, (0 + Row_)) & vbTab)
+			Ret.Write(G_KomaAreaArray(KomaX0, (0 + Row_)) & vbTab)
+			Ret.Write(G_KomaAreaArray(KomaY0, (0 + Row_)) & vbTab)
+			Ret.Write(G_KomaAreaArray(KomaW, (0 + Row_)) & vbTab)
+			Ret.Write(G_KomaAreaArray(KomaH, (0 + Row_)) & vbTab)
+			Ret.Write(G_KomaAreaArray(KomaP, (0 + Row_)) & vbTab)
+			Ret.Write(G_KomaAreaArray(KomaPDir, (0 + Row_)) & vbNewLine)
 		Next Row_
 
 		Ret.Close()
@@ -618,10 +618,10 @@ Partial Module Module1
 			Call F_OutPara(wk_StartP)
 		Else
 			Call F_OutParaLF("[Source]")
-			Call F_OutParaLF("BXP_Ver=2.200812251720")
-			Call F_OutParaLF("ファイル=" & SS_(0))
-			Call F_OutParaLF("作成日=" & SS_(1))
-			Call F_OutParaLF("サイズ=" & SS_(2))
+			Call F_OutParaLF("BXP_Ver=" & G_BXP_Ver)
+			Call F_OutParaLF("ファイル=" & SS_(C_FileName))
+			Call F_OutParaLF("作成日=" & SS_(C_CreatedDate))
+			Call F_OutParaLF("サイズ=" & SS_(C_FileSize))
 			Call F_OutParaLF("セクション名=" & G_OutSection)
 			Call F_OutParaLF("")
 			Call F_LogOut("10-2．頁体裁定義タグの出力")
@@ -649,25 +649,25 @@ Partial Module Module1
 
 
 			' Example: 150000 / 10000 gives 15 for mm.
-			HandouroX1 = G_CS_StartPosX / G_UnitBunbo
-			HandouroY1 = G_CS_StartPosY / G_UnitBunbo
+			StartPosX = G_CS_StartPosX / G_UnitBunbo
+			StartPosY = G_CS_StartPosY / G_UnitBunbo
 			Call F_OutParaLF(";(全｜奇｜偶)頁開始位置(横｜縦)=xy" & vbTab & vbTab & "偶数頁で異なる場合は双方記述。")
-			Call F_OutParaLF("全頁開始位置横=" & HandouroX1)
-			Call F_OutParaLF("全頁開始位置縦=" & HandouroY1)
+			Call F_OutParaLF("全頁開始位置横=" & StartPosX)
+			Call F_OutParaLF("全頁開始位置縦=" & StartPosY)
 
 			Call F_OutParaLF(";版面サイズ(横｜縦)=(x|y)")
-			Call F_OutParaLF("版面サイズ横=" & G_HanduraW / G_UnitBunbo)
-			Call F_OutParaLF("版面サイズ縦=" & G_HanduraH / G_UnitBunbo)
+			Call F_OutParaLF("版面サイズ横=" & G_HanmenW / G_UnitBunbo)
+			Call F_OutParaLF("版面サイズ縦=" & G_HanmenH / G_UnitBunbo)
 
 			If G_CreateS_file = "" Then
 				'空いている左上コマを記述
 				For G_CS_BaseNo = 0 To UBound(G_KomaAreaArray, 2)
-					If Not IsNothing(G_KomaAreaArray(3, (0 + G_CS_BaseNo))) Then
-						GridKyori_W = G_KomaAreaArray(3, (0 + G_CS_BaseNo))
-						GridKyori_H = G_KomaAreaArray(4, (0 + G_CS_BaseNo))
+					If Not IsNothing(G_KomaAreaArray(KomaW, (0 + G_CS_BaseNo))) Then
+						GridKyori_W = G_KomaAreaArray(KomaW, (0 + G_CS_BaseNo))
+						GridKyori_H = G_KomaAreaArray(KomaH, (0 + G_CS_BaseNo))
 					End If
 
-					If (G_KomaAreaArray(0, (0 + G_CS_BaseNo)) = "格子基本サイズ") Or (G_KomaAreaArray(0, (0 + G_CS_BaseNo)) = "基本格子サイズ") Or (G_KomaAreaArray(0, (0 + G_CS_BaseNo)) = "先頭格子") Then
+					If (G_KomaAreaArray(KomaID, (0 + G_CS_BaseNo)) = "格子基本サイズ") Or (G_KomaAreaArray(KomaID, (0 + G_CS_BaseNo)) = "基本格子サイズ") Or (G_KomaAreaArray(KomaID, (0 + G_CS_BaseNo)) = "先頭格子") Then
 
 						Exit For
 					End If
@@ -681,7 +681,7 @@ Partial Module Module1
 
 			' The origin is top-left when the base cell's X lies in the left half of the spare
 			' width, e.g. width 1000 with a 200 cell gives a threshold of 400.
-			If G_KomaAreaArray(1, (0 + G_CS_BaseNo)) <= (G_HanduraW - G_KomaAreaArray(3, (0 + G_CS_BaseNo))) / 2 Then
+			If G_KomaAreaArray(KomaX0, (0 + G_CS_BaseNo)) <= (G_HanmenW - G_KomaAreaArray(KomaW, (0 + G_CS_BaseNo))) / 2 Then
 				G_Origin = "左上"
 
 			Else
@@ -699,8 +699,8 @@ Partial Module Module1
 			Dim GridSuuW As Object
 			Dim GridSuuH As Object
 
-			GridSuuW = F_GetGridSuuM(G_HanduraW, GridKyori_W, G_CS_SpaceW, G_CS_MaxLineID)
-			GridSuuH = F_GetGridSuuM(G_HanduraH, GridKyori_H, G_CS_SpaceH, 0)
+			GridSuuW = F_GetGridSuuM(G_HanmenW, GridKyori_W, G_CS_SpaceW, G_CS_MaxLineID)
+			GridSuuH = F_GetGridSuuM(G_HanmenH, GridKyori_H, G_CS_SpaceH, 0)
 
 			Call F_OutParaLF("格子数横=" & GridSuuW)
 			Call F_OutParaLF("格子数縦=" & GridSuuH)
@@ -744,7 +744,7 @@ Partial Module Module1
 				' flagged by F_SearchDefKoma are written only as $参考$ references.
 				If GridNo = -1 Then
 					Call F_OutParaLF("コマ名=$参考$" & S_KomaID)
-				ElseIf G_KomaAreaArray(3, GridNo) <= 0 Or G_KomaAreaArray(4, GridNo) <= 0 Then
+				ElseIf G_KomaAreaArray(KomaW, GridNo) <= 0 Or G_KomaAreaArray(KomaH, GridNo) <= 0 Then
 					Call F_OutParaLF("コマ名=$参考$" & S_KomaID)
 				ElseIf InStr(G_InvalidKoma, "●" & S_KomaID & "●") > 0 Then
 					Call F_OutParaLF("コマ名=$参考$" & S_KomaID)
@@ -759,12 +759,12 @@ Partial Module Module1
 					GridNo = 1
 				End If
 
-				Dim comma_w As Object
-				Dim comma_h As Object
-				comma_w = G_KomaAreaArray(3, GridNo) / G_UnitBunbo
-				comma_h = G_KomaAreaArray(4, GridNo) / G_UnitBunbo
-				Call F_OutParaLF("コマ幅=" & comma_w)
-				Call F_OutParaLF("コマ高=" & comma_h)
+				Dim koma_w As Object
+				Dim koma_h As Object
+				koma_w = G_KomaAreaArray(KomaW, GridNo) / G_UnitBunbo
+				koma_h = G_KomaAreaArray(KomaH, GridNo) / G_UnitBunbo
+				Call F_OutParaLF("コマ幅=" & koma_w)
+				Call F_OutParaLF("コマ高=" & koma_h)
 
 				BoxNo = 0
 			End If
@@ -788,21 +788,21 @@ Partial Module Module1
 					Call F_OutParaLF("画像ファイル=""" & G_FigureArray(AN_ImportImageFilePath, Fno) & """")
 				End If
 
-				Dim comma_x As Object
-				Dim comma_y As Object
+				Dim koma_x As Object
+				Dim koma_y As Object
 				Dim komabox_w As Object
 				Dim komabox_h As Object
 				Dim FigRotate As Object
 				' Position is relative to the cell origin, e.g. Left 1200 in a cell at 1000 gives
 				' 0.02 mm.
-				comma_x = (G_FigureArray(AN_Left, Fno) - G_KomaAreaArray(1, GridNo)) / G_UnitBunbo
-				comma_y = (G_FigureArray(AN_Top, Fno) - G_KomaAreaArray(2, GridNo)) / G_UnitBunbo
+				koma_x = (G_FigureArray(AN_Left, Fno) - G_KomaAreaArray(KomaX0, GridNo)) / G_UnitBunbo
+				koma_y = (G_FigureArray(AN_Top, Fno) - G_KomaAreaArray(KomaY0, GridNo)) / G_UnitBunbo
 				komabox_w = (G_FigureArray(AN_Right, Fno) - G_FigureArray(AN_Left, Fno)) / G_UnitBunbo
 				komabox_h = (G_FigureArray(AN_Bottom, Fno) - G_FigureArray(AN_Top, Fno)) / G_UnitBunbo
 				FigRotate = G_FigureArray(AN_FigRotate, Fno)
 
-				Call F_OutParaLF("相対位置横=" & comma_x)
-				Call F_OutParaLF("相対位置縦=" & comma_y)
+				Call F_OutParaLF("相対位置横=" & koma_x)
+				Call F_OutParaLF("相対位置縦=" & koma_y)
 				Call F_OutParaLF("BOX幅=" & komabox_w)
 				Call F_OutParaLF("BOX高=" & komabox_h)
 				Call F_OutParaLF("形状種=" & Mid(G_FigureArray(AN_FigShape, Fno), 2))

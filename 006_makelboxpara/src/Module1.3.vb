@@ -443,32 +443,32 @@ Partial Module Module1
         Dim Wstr1 As Object = """"  '"
         Dim Wstr2 As Object = """"""    '""
 
-        Dim Wue As Object, Wtemp As String
+        Dim Wname As Object, Wtemp As String
 
 
         ' Drops the first two characters, the slash and switch letter. For example, "/s:Main"
         ' becomes ":Main", and input shorter than three characters becomes an empty string.
         Wtemp = Mid(Wquot_name, 3)
 
-        Wue = Wtemp                                             '初期値
+        Wname = Wtemp                                             '初期値
 
         ' Quotes are removed only when the text right after the switch letter starts and ends with
         ' one. For example, /i"C:\a b.smd" gives C:\a b.smd. A single-character value that is just
         ' a quote passes this test, and Mid then gets a length of -1 and raises an exception.
         If Left(Wtemp, 1) = Wstr1 And Right(Wtemp, 1) = Wstr1 Then
-            Wue = Mid(Wtemp, 2, Len(Wtemp) - 2)
+            Wname = Mid(Wtemp, 2, Len(Wtemp) - 2)
 
         Else
-            Wue = Wtemp
+            Wname = Wtemp
         End If
 
         ' The colon is checked after the quote test, so "/s:Main" gives Main, but /s:"a b" keeps
         ' its quotes and gives "a b". Only one leading colon is removed.
-        If Left(Wue, 1) = ":" Then
-            Wue = Mid(Wue, 2)
+        If Left(Wname, 1) = ":" Then
+            Wname = Mid(Wname, 2)
         End If
 
-        F_GetName = Wue
+        F_GetName = Wname
 
     End Function
 

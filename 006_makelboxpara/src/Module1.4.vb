@@ -24,8 +24,8 @@ Partial Module Module1
         Call Err.Clear()
         ' With no log path set, messages are dropped silently.
         If G_log_file <> "" Then
-            ' Mode 8 appends, True creates a missing file, and -1 writes Unicode.
-            textfile = G_fso.OpenTextFile(G_log_file, 8, True, -1)
+            ' True creates a missing file.
+            textfile = G_fso.OpenTextFile(G_log_file, ForAppending, True, C_Unicode)
             If Err.Number = 0 Then
                 message_out = Now & " " & "(MakeBXP)-> " & message
                 Call textfile.WriteLine(message_out)
@@ -47,8 +47,8 @@ Partial Module Module1
 
         Dim textfile
         If G_return_value_file <> "" Then
-            ' Mode 2 overwrites the file, so only the last return code remains. -1 writes Unicode.
-            textfile = G_fso.OpenTextFile(G_return_value_file, 2, True, -1)
+            ' Writing overwrites the file, so only the last return code remains.
+            textfile = G_fso.OpenTextFile(G_return_value_file, ForWriting, True, C_Unicode)
             Call textfile.WriteLine(return_value)
             Call textfile.Close()
         End If
@@ -70,8 +70,8 @@ Partial Module Module1
 
         Dim txtFile
         Dim arrText() As String
-        ' Mode 1 only reads and does not create the file. An open failure aborts the program.
-        txtFile = G_fso.OpenTextFile(G_CreateS_file, 1, False)
+        ' Reading with False does not create the file. An open failure aborts the program.
+        txtFile = G_fso.OpenTextFile(G_CreateS_file, ForReading, False)
         If Err.Number = 0 Then
             Do While Not (txtFile.AtEndOfStream)
                 ' Only text between the first and second "=" is kept, so "a=b=c" gives "b". The

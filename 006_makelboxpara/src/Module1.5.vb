@@ -21,7 +21,7 @@ Partial Module Module1
         End If
         L_Ret = A_Figure.ExportText2(2, G_BoxTextWork)
         If G_fso.FileExists(G_BoxTextWork) = True Then
-            L_tsInput = G_fso.OpenTextFile(G_BoxTextWork, 1, True, -1)
+            L_tsInput = G_fso.OpenTextFile(G_BoxTextWork, ForReading, True, C_Unicode)
             Do Until L_tsInput.AtEndOfStream
                 ' Each line ends with the full-width "￥ｎ" marker; the ID searches turn it into a
                 ' ">" delimiter.
@@ -220,13 +220,13 @@ Partial Module Module1
     Sub F_FindInvalidKoma
         Dim L_Koma, L_Ix
         For L_Ix = 1 To UBound(G_KomaAreaArray, 2) Step 1
-            L_Koma = "●" & G_KomaAreaArray(0, 0+L_Ix) & "●"
+            L_Koma = "●" & G_KomaAreaArray(KomaID, 0+L_Ix) & "●"
             ' A negative value in row 3 or 4 marks the panel invalid.
-            If G_KomaAreaArray(3, L_Ix) < 0 Or G_KomaAreaArray(4, 0+L_Ix) < 0 Then
+            If G_KomaAreaArray(KomaW, L_Ix) < 0 Or G_KomaAreaArray(KomaH, 0+L_Ix) < 0 Then
                 ' The check looks for ●ID● but only ID● is appended, so the list must already
                 ' start with ●.
                 If InStr(G_InvalidKoma, L_Koma) = 0 Then
-                    G_InvalidKoma = G_InvalidKoma & G_KomaAreaArray(0, 0+L_Ix) & "●"
+                    G_InvalidKoma = G_InvalidKoma & G_KomaAreaArray(KomaID, 0+L_Ix) & "●"
                 End If
             End If
         Next

@@ -124,7 +124,7 @@ Partial Module Module1
         ' Unlike F_ExistKomaID, this checks from record 0 up to and including A_RecNo.
         For i = 0 To A_RecNo
 
-            If G_KomaAreaArray(0, 0 + i) = A_KomaID Then
+            If G_KomaAreaArray(KomaID, 0 + i) = A_KomaID Then
                 F_StoredKomaArea = True
                 Exit For
             End If
@@ -139,15 +139,15 @@ Partial Module Module1
     '--------------------------------------------------------------------------------
     Public Function F_GetFileName(ByVal A_FileName)
 
-        Dim target_file_MSGArray
-        Dim target_file_MSGArray2() As String
+        Dim path_parts
+        Dim name_parts() As String
 
         ' "C:\work\p01.v2.txt" gives "p01": only the last path part is kept, and it is cut at its
         ' first dot, not its last.
-        target_file_MSGArray = Split(A_FileName, "\")
-        If UBound(target_file_MSGArray) >= 0 Then
-            target_file_MSGArray2 = Split(target_file_MSGArray(UBound(target_file_MSGArray)), ".")
-            F_GetFileName = target_file_MSGArray2(0)
+        path_parts = Split(A_FileName, "\")
+        If UBound(path_parts) >= 0 Then
+            name_parts = Split(path_parts(UBound(path_parts)), ".")
+            F_GetFileName = name_parts(0)
         Else
             F_GetFileName = ""
         End If
@@ -164,13 +164,13 @@ Partial Module Module1
         Dim objTS            ' f_soのオブジェクト
 
         If A_Str = "" Then
-            ' Empty text truncates: mode 2 opens for writing, creates the file if needed, and
-            ' writes Unicode (-1). Call this once before any output.
-            objTS = G_fso.OpenTextFile(G_out_param, 2, True, -1)
+            ' Empty text truncates: the file is opened for writing and created if needed. Call
+            ' this once before any output.
+            objTS = G_fso.OpenTextFile(G_out_param, ForWriting, True, C_Unicode)
             objTS.close()
         Else
             ' ファイルを開く
-            objTS = G_fso.OpenTextFile(G_out_param, 8, True, -1)
+            objTS = G_fso.OpenTextFile(G_out_param, ForAppending, True, C_Unicode)
             ' ファイルに書き込む、文字列を渡す
             objTS.Write(A_Str)
             ' ファイルを閉じる
@@ -210,7 +210,7 @@ Partial Module Module1
         F_SearchKomaArray = -1
 
         For i = 0 To UBound(G_KomaAreaArray, 2)
-            If G_KomaAreaArray(0, 0 + i) = A_KomaID Then
+            If G_KomaAreaArray(KomaID, 0 + i) = A_KomaID Then
                 F_SearchKomaArray = i
                 Exit For
             End If
@@ -392,8 +392,8 @@ Partial Module Module1
         F_GetGridSizeW = 10000
 
         For I1 = 0 To UBound(G_KomaAreaArray, 2)
-            If G_KomaAreaArray(5, 0 + I1) = A_BaseNo Then
-                F_GetGridSizeW = G_KomaAreaArray(3, 0 + I1)
+            If G_KomaAreaArray(KomaP, 0 + I1) = A_BaseNo Then
+                F_GetGridSizeW = G_KomaAreaArray(KomaW, 0 + I1)
             End If
         Next
 
@@ -405,13 +405,13 @@ Partial Module Module1
         F_GetGridSizeH = 10000
 
         For I1 = 0 To UBound(G_KomaAreaArray, 2)
-            If G_KomaAreaArray(5, 0 + I1) = A_BaseNo Then
-                F_GetGridSizeH = G_KomaAreaArray(4, 0 + I1)
+            If G_KomaAreaArray(KomaP, 0 + I1) = A_BaseNo Then
+                F_GetGridSizeH = G_KomaAreaArray(KomaH, 0 + I1)
             End If
         Next
 
     End Function
-    Function F_GetGridSuuM(ByVal A_HanduraW, ByVal A_GridW, ByVal A_SpaceW, ByVal A_MaxLineID)
+    Function F_GetGridSuuM(ByVal A_HanmenW, ByVal A_GridW, ByVal A_SpaceW, ByVal A_MaxLineID)
 
         ' A positive A_MaxLineID overrides the computed count.
         If A_MaxLineID > 0 Then
@@ -420,7 +420,7 @@ Partial Module Module1
             F_GetGridSuuM = 1
         Else
             ' Rounds half up. With width 98, space 2 and grid 20: (98+2)/20 = 5, and Int(5.5) = 5.
-            F_GetGridSuuM = Int((A_HanduraW + A_SpaceW) / A_GridW + 0.5)
+            F_GetGridSuuM = Int((A_HanmenW + A_SpaceW) / A_GridW + 0.5)
         End If
 
     End Function
@@ -466,8 +466,8 @@ Partial Module Module1
         On Error Resume Next
         Err.Clear()
         ' ファイルを開く
-        objTS = G_fso.OpenTextFile(A_param, 1, False, -1)
-        ' A file that is missing or cannot be opened yields "". Mode 1 with False reads only and
+        objTS = G_fso.OpenTextFile(A_param, ForReading, False, C_Unicode)
+        ' A file that is missing or cannot be opened yields "". Reading with False
         ' never creates the file.
         If Err.Number <> 0 Then Exit Function
         ' ファイルの最後まで行を読み込む。

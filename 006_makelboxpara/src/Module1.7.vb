@@ -5,7 +5,6 @@ Partial Module Module1
     Dim G_fso As Object
     Dim G_alert As Object
 
-    '進捗状況=2017/5/29 21:20 作成中：もとはsample_码.aete.syori3.vbsだったこれを動かすのがこのコードの目的
     Function F_GetLastSource( _
            ByVal A_LastPara As Object _
         ) As Object
@@ -15,15 +14,15 @@ Partial Module Module1
         Dim v_FlagBuild As Object = False
         Dim v_key() As String
         Dim v_para() As String
-        Dim v_Msgout As String
+        Dim v_keyname As String
 
         ' Slots are 0 file name, 1 creation date, 2 size and 3 BXP_Ver; a key that is never found
         ' stays -1.
-        ReDim A_Parms(3)
-        A_Parms(0) = -1
-        A_Parms(1) = -1
-        A_Parms(2) = -1
-        A_Parms(3) = -1
+        ReDim A_Parms(C_Ver)
+        A_Parms(C_FileName) = -1
+        A_Parms(C_CreatedDate) = -1
+        A_Parms(C_FileSize) = -1
+        A_Parms(C_Ver) = -1
         v_para = Split(A_LastPara, vbCrLf)
         ' Lines are split on CR+LF only. Once "[Source]" is seen the flag is never reset, so keys
         ' in any later section are read too, and a repeated key overwrites the earlier value.
@@ -34,15 +33,15 @@ Partial Module Module1
                 v_key = Split(v_para(0 + v_a), "=")
                 ' A line with no "=" or with more than one "=" is ignored.
                 If UBound(v_key) = 1 Then
-                    v_Msgout = v_key(0)
-                    If v_Msgout = "BXP_Ver" Then
-                        A_Parms(3) = v_key(1)
-                    ElseIf v_Msgout = "ファイル" Then
-                        A_Parms(0) = v_key(1)
-                    ElseIf v_Msgout = "作成日" Then
-                        A_Parms(1) = v_key(1)
-                    ElseIf v_Msgout = "サイズ" Then
-                        A_Parms(2) = v_key(1)
+                    v_keyname = v_key(0)
+                    If v_keyname = "BXP_Ver" Then
+                        A_Parms(C_Ver) = v_key(1)
+                    ElseIf v_keyname = "ファイル" Then
+                        A_Parms(C_FileName) = v_key(1)
+                    ElseIf v_keyname = "作成日" Then
+                        A_Parms(C_CreatedDate) = v_key(1)
+                    ElseIf v_keyname = "サイズ" Then
+                        A_Parms(C_FileSize) = v_key(1)
                     End If
                 End If
             End If
@@ -52,7 +51,6 @@ Partial Module Module1
     End Function
 
 
-    '進捗状況=2017/5/29 21:20 作成中：もとはsample_码.aete.syori3.vbsだったこれを動かすのがこのコードの目的
     Function F_GetThisSource( _
            ByVal A_b2file As Object _
         ) As Object
@@ -84,7 +82,6 @@ Partial Module Module1
     End Function
 
 
-    '進捗状況=2017/5/29 20:40 作成中：もとはsample_码.aete.syori3.vbsだったこれを動かすのがこのコードの目的
     Function F_EncWquot( _
               ByVal A_Text As Object _
            ) As Object

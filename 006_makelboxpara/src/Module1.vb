@@ -65,12 +65,12 @@ Partial Module Module1
     G_Origin,
     G_CompDir,
     G_FontName,
-    G_HanduraH,
-    G_HanduraW,
-    G_HanduraX,
-    G_HanduraY,
-    G_HanduraXe,
-    G_HanduraYe As Object
+    G_HanmenH,
+    G_HanmenW,
+    G_HanmenX,
+    G_HanmenY,
+    G_HanmenXe,
+    G_HanmenYe As Object
 
     ''' <summary>
     ''' Starts as an empty string, while the other Object fields start as Nothing.
