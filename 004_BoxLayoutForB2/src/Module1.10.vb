@@ -13,52 +13,52 @@ Partial Module Module1
         I_KomaLayTbCnt = UBound(G_KomaLayTb, 2) + 1
         ' ReDim Preserve can only grow the last dimension. Rows stay 0..16 and one koma column is
         ' added.
-        ReDim Preserve G_KomaLayTb(16, I_KomaLayTbCnt)
+        ReDim Preserve G_KomaLayTb(CA_KmL_Size, I_KomaLayTbCnt)
         loopCnt = 1
         I_KomaInfoCnt = 1
-        G_KomaLayTb(10, I_KomaLayTbCnt) = A_KomaName
+        G_KomaLayTb(CA_KmL_KomaName, I_KomaLayTbCnt) = A_KomaName
         '名前←→配置シートにコマ名が無ければコマ割編集シートのコマ名に紐付けて探す
         For I_KomaInfoCnt = 1 To UBound(G_KomaInfo, 2)
-            If G_KomaLayTb(10, I_KomaLayTbCnt) = G_KomaInfo(1, I_KomaInfoCnt) Then
-                G_KomaLayTb(6, I_KomaLayTbCnt) = G_KomaInfo(2, I_KomaInfoCnt)
-                G_KomaLayTb(7, I_KomaLayTbCnt) = G_KomaInfo(3, I_KomaInfoCnt)
-                G_KomaLayTb(8, I_KomaLayTbCnt) = 0
-                G_KomaLayTb(9, I_KomaLayTbCnt) = 0
-                G_KomaLayTb(15, I_KomaLayTbCnt) = G_KomaInfo(0, I_KomaInfoCnt)
+            If G_KomaLayTb(CA_KmL_KomaName, I_KomaLayTbCnt) = G_KomaInfo(CA_KomName, I_KomaInfoCnt) Then
+                G_KomaLayTb(CA_KmL_W, I_KomaLayTbCnt) = G_KomaInfo(CA_KomW, I_KomaInfoCnt)
+                G_KomaLayTb(CA_KmL_H, I_KomaLayTbCnt) = G_KomaInfo(CA_KomH, I_KomaInfoCnt)
+                G_KomaLayTb(CA_KmL_VW, I_KomaLayTbCnt) = 0
+                G_KomaLayTb(CA_KmL_VH, I_KomaLayTbCnt) = 0
+                G_KomaLayTb(CA_KmL_PgTNo, I_KomaLayTbCnt) = G_KomaInfo(CA_PgStyleNo, I_KomaInfoCnt)
                 Exit For
             End If
         Next
         '名前←→配置シートにコマ名が無ければコマ割シートの柱ノンブルに紐付けて探す
         If I_KomaInfoCnt > UBound(G_KomaInfo, 2) Then
             For loopCnt = 1 To UBound(G_PageInfo, 2)
-                If G_PageInfo(0, loopCnt) <> "" Then
-                    G_KomaLayTb(15, I_KomaLayTbCnt) = loopCnt
-                    G_KomaLayTb(6, I_KomaLayTbCnt) = G_PageInfo(7, loopCnt)
-                    G_KomaLayTb(7, I_KomaLayTbCnt) = G_PageInfo(8, loopCnt)
-                    G_KomaLayTb(8, I_KomaLayTbCnt) = 0
-                    G_KomaLayTb(9, I_KomaLayTbCnt) = 0
+                If G_PageInfo(CA_PgStyleName, loopCnt) <> "" Then
+                    G_KomaLayTb(CA_KmL_PgTNo, I_KomaLayTbCnt) = loopCnt
+                    G_KomaLayTb(CA_KmL_W, I_KomaLayTbCnt) = G_PageInfo(CA_PgGridW, loopCnt)
+                    G_KomaLayTb(CA_KmL_H, I_KomaLayTbCnt) = G_PageInfo(CA_PgGridH, loopCnt)
+                    G_KomaLayTb(CA_KmL_VW, I_KomaLayTbCnt) = 0
+                    G_KomaLayTb(CA_KmL_VH, I_KomaLayTbCnt) = 0
                     Exit For
                 End If
             Next
         End If
         '以下全てに通用（仮組み用からコピー
-        G_KomaLayTb(0, I_KomaLayTbCnt) = G_KomaLayTb(0, I_KomaLayTbCnt - 1)
+        G_KomaLayTb(CA_KmL_MasterName, I_KomaLayTbCnt) = G_KomaLayTb(CA_KmL_MasterName, I_KomaLayTbCnt - 1)
 
-        If G_KomaLayTb(1, I_KomaLayTbCnt - 1) = "" Then
-            G_KomaLayTb(1, I_KomaLayTbCnt) = G_b2_section
+        If G_KomaLayTb(CA_KmL_SectionName, I_KomaLayTbCnt - 1) = "" Then
+            G_KomaLayTb(CA_KmL_SectionName, I_KomaLayTbCnt) = G_b2_section
         Else
-            G_KomaLayTb(1, I_KomaLayTbCnt) = G_KomaLayTb(1, I_KomaLayTbCnt - 1)
+            G_KomaLayTb(CA_KmL_SectionName, I_KomaLayTbCnt) = G_KomaLayTb(CA_KmL_SectionName, I_KomaLayTbCnt - 1)
         End If
 
-        If G_KomaLayTb(2, I_KomaLayTbCnt - 1) = "" Then
+        If G_KomaLayTb(CA_KmL_LayoutDir, I_KomaLayTbCnt - 1) = "" Then
             ' loopCnt is still 1 when a koma name matched above, so this reads page column 1.
             ' Otherwise it is the page found by the fallback loop.
-            G_KomaLayTb(2, I_KomaLayTbCnt) = G_PageInfo(11, loopCnt)
+            G_KomaLayTb(CA_KmL_LayoutDir, I_KomaLayTbCnt) = G_PageInfo(CA_PgLayDir, loopCnt)
         Else
-            G_KomaLayTb(2, I_KomaLayTbCnt) = G_KomaLayTb(2, I_KomaLayTbCnt - 1)
+            G_KomaLayTb(CA_KmL_LayoutDir, I_KomaLayTbCnt) = G_KomaLayTb(CA_KmL_LayoutDir, I_KomaLayTbCnt - 1)
         End If
 
-        G_KomaLayTb(3, I_KomaLayTbCnt) = G_CurrPageNo
+        G_KomaLayTb(CA_KmL_PageNo, I_KomaLayTbCnt) = G_CurrPageNo
 
         '-----関数正常終了------
         F_Extend_KomaLayTbl = I_KomaLayTbCnt
@@ -76,22 +76,22 @@ Partial Module Module1
         For loopCnt = 1 To UBound(G_KomaInfo, 2)
 
             ' 作成中のコマと同じコマ名なら
-            If G_KomaInfo(1, loopCnt) = G_KomaLayTb(10, A_KomaLayTbCnt) Then
+            If G_KomaInfo(CA_KomName, loopCnt) = G_KomaLayTb(CA_KmL_KomaName, A_KomaLayTbCnt) Then
 
                 ' コマ順からマス(boX)のインフォを確かめるために
                 For LoopCnt2 = 1 To UBound(G_BoxInfo, 2)
 
-                    If G_BoxInfo(1, LoopCnt2) = loopCnt Then
+                    If G_BoxInfo(CA_BoxKomaTNo, LoopCnt2) = loopCnt Then
 
                         I_BoxLayTbCnt = UBound(G_BoxLayTb, 2) + 1 ' 列を広げる
                         ' Rows 0..66 must match the copy loop below, so G_BoxInfo needs at least
                         ' 67 rows.
-                        ReDim Preserve G_BoxLayTb(66, I_BoxLayTbCnt) ' 広げたスペースに
+                        ReDim Preserve G_BoxLayTb(CA_BoxTSize, I_BoxLayTbCnt) ' 広げたスペースに
                         For LoopCnt3 = 0 To 66
                             G_BoxLayTb(LoopCnt3, I_BoxLayTbCnt) = G_BoxInfo(LoopCnt3, LoopCnt2)
                         Next
 
-                        G_BoxLayTb(1, I_BoxLayTbCnt) = A_KomaLayTbCnt
+                        G_BoxLayTb(CA_BoxKomaTNo, I_BoxLayTbCnt) = A_KomaLayTbCnt
                         O_BoxLayTbCnt = I_BoxLayTbCnt
 
                     End If
@@ -102,19 +102,19 @@ Partial Module Module1
         ' コマ内のマスの範囲を作ってる
         For I_BoxLayTbCnt = 1 To UBound(G_BoxLayTb, 2)
 
-            If IsDBNull(G_BoxLayTb(1, I_BoxLayTbCnt)) = True _
-            Or IsNumeric(G_BoxLayTb(1, I_BoxLayTbCnt)) = False Then
+            If IsDBNull(G_BoxLayTb(CA_BoxKomaTNo, I_BoxLayTbCnt)) = True _
+            Or IsNumeric(G_BoxLayTb(CA_BoxKomaTNo, I_BoxLayTbCnt)) = False Then
             Else
 
-                If G_BoxLayTb(1, I_BoxLayTbCnt) = A_KomaLayTbCnt Then
+                If G_BoxLayTb(CA_BoxKomaTNo, I_BoxLayTbCnt) = A_KomaLayTbCnt Then
 
                     ' A box whose width or height equals the koma's gets -1, the same value a
                     ' newly created box receives in F_Find_BoxLayTbl.
-                    If G_BoxLayTb(7, I_BoxLayTbCnt) = G_KomaLayTb(6, A_KomaLayTbCnt) Then
-                        G_BoxLayTb(7, I_BoxLayTbCnt) = -1
+                    If G_BoxLayTb(CA_BoxWidth, I_BoxLayTbCnt) = G_KomaLayTb(CA_KmL_W, A_KomaLayTbCnt) Then
+                        G_BoxLayTb(CA_BoxWidth, I_BoxLayTbCnt) = -1
                     End If
-                    If G_BoxLayTb(8, I_BoxLayTbCnt) = G_KomaLayTb(7, A_KomaLayTbCnt) Then
-                        G_BoxLayTb(8, I_BoxLayTbCnt) = -1
+                    If G_BoxLayTb(CA_BoxHeight, I_BoxLayTbCnt) = G_KomaLayTb(CA_KmL_H, A_KomaLayTbCnt) Then
+                        G_BoxLayTb(CA_BoxHeight, I_BoxLayTbCnt) = -1
                     End If
                 End If
             End If
@@ -137,9 +137,9 @@ Partial Module Module1
         ' 新しく作成した小/マスのコマ部分を探す
         For loopCnt = UBound(G_BoxLayTb, 2) To 1 Step -1
             ' 小/マスのコマ部分に情報が入っていることや、同じコマ名であることを確認、そのときのマス名も同じなら
-            If IsNumeric(G_BoxLayTb(1, loopCnt)) Then
-                If G_BoxLayTb(1, loopCnt) = A_KomaLayTbCnt _
-                And G_BoxLayTb(3, loopCnt) = A_BoxName Then
+            If IsNumeric(G_BoxLayTb(CA_BoxKomaTNo, loopCnt)) Then
+                If G_BoxLayTb(CA_BoxKomaTNo, loopCnt) = A_KomaLayTbCnt _
+                And G_BoxLayTb(CA_BoxName, loopCnt) = A_BoxName Then
 
                     O_BoxLayTbCnt = loopCnt
                     Exit For
@@ -151,8 +151,8 @@ Partial Module Module1
         If O_BoxLayTbCnt = 0 And Left(A_BoxName, 1) = "F" Then
             For loopCnt = UBound(G_BoxLayTb, 2) To 1 Step -1
                 ' 小/マスのコマ部分に情報が入っていることや、同じコマ名であることを確認、そのときのマス名も同じなら
-                If IsNumeric(G_BoxLayTb(1, loopCnt)) Then
-                    If G_BoxLayTb(1, loopCnt) = A_KomaLayTbCnt _
+                If IsNumeric(G_BoxLayTb(CA_BoxKomaTNo, loopCnt)) Then
+                    If G_BoxLayTb(CA_BoxKomaTNo, loopCnt) = A_KomaLayTbCnt _
                     And G_BoxLayTb(CA_BoxFigID, loopCnt) = A_BoxName Then
 
                         O_BoxLayTbCnt = loopCnt
@@ -166,13 +166,13 @@ Partial Module Module1
         ' occurs.
         If O_BoxLayTbCnt = 0 Then
             loopCnt = UBound(G_BoxLayTb, 2) + 1
-            ReDim Preserve G_BoxLayTb(66, loopCnt)
+            ReDim Preserve G_BoxLayTb(CA_BoxTSize, loopCnt)
 
-            G_BoxLayTb(3, loopCnt) = A_BoxName
-            G_BoxLayTb(1, loopCnt) = A_KomaLayTbCnt
-            G_BoxLayTb(7, loopCnt) = -1
-            G_BoxLayTb(8, loopCnt) = -1
-            G_BoxLayTb(0, loopCnt) = G_KomaLayTb(15, A_KomaLayTbCnt)
+            G_BoxLayTb(CA_BoxName, loopCnt) = A_BoxName
+            G_BoxLayTb(CA_BoxKomaTNo, loopCnt) = A_KomaLayTbCnt
+            G_BoxLayTb(CA_BoxWidth, loopCnt) = -1
+            G_BoxLayTb(CA_BoxHeight, loopCnt) = -1
+            G_BoxLayTb(CA_BoxPgTNo, loopCnt) = G_KomaLayTb(CA_KmL_PgTNo, A_KomaLayTbCnt)
             O_BoxLayTbCnt = loopCnt
         End If
 
@@ -187,7 +187,7 @@ Partial Module Module1
         Dim KNo, V_n, V_m As Object
         Dim WkAry() As Object
 
-        I_KomaInfoCnt = G_KomaLayTb(15, A_KomaLayTbCnt)
+        I_KomaInfoCnt = G_KomaLayTb(CA_KmL_PgTNo, A_KomaLayTbCnt)
         '位置・大きさ情報を配置シートから保存(F_Store)
         Call F_StoreKomaLay(6)
         Call F_StoreKomaLay(7)
@@ -196,8 +196,8 @@ Partial Module Module1
         Call F_StoreKomaLay(11)
         Call F_StoreKomaLay(12)
 
-        If G_KomaLayLine(5) = "$未計算$" Then
-            G_K = G_KomaLayLine(4)
+        If G_KomaLayLine(CA_KmL_Y) = "$未計算$" Then
+            G_K = G_KomaLayLine(CA_KmL_X)
 
             Call SetTmpArrayNo4TateGumi(A_KomaLayTbCnt)
 
@@ -208,8 +208,8 @@ Partial Module Module1
 
             ' These are cleared so that the copy loop below does not write the raw position text
             ' over the coordinates just computed.
-            G_KomaLayLine(4) = ""
-            G_KomaLayLine(5) = ""
+            G_KomaLayLine(CA_KmL_X) = ""
+            G_KomaLayLine(CA_KmL_Y) = ""
 
             '===コマ数指定とx:y指定
             If InStr(1, G_K, ",") >= 1 Then
@@ -218,9 +218,9 @@ Partial Module Module1
                 ' not set.
                 If IsNumeric(WkAry(0)) And IsNumeric(WkAry(1)) Then
 
-                    G_KomaLayTb(4, A_KomaLayTbCnt) = F_MinMaxL(WkAry(0), -2 * G_MaxPageW, 2 * G_MaxPageW)
-                    G_KomaLayTb(5, A_KomaLayTbCnt) = F_MinMaxL(WkAry(1), -2 * G_MaxPageH, 2 * G_MaxPageH)
-                    G_KomaLayTb(16, A_KomaLayTbCnt) = "$位置確定済み$"
+                    G_KomaLayTb(CA_KmL_X, A_KomaLayTbCnt) = F_MinMaxL(WkAry(0), -2 * G_MaxPageW, 2 * G_MaxPageW)
+                    G_KomaLayTb(CA_KmL_Y, A_KomaLayTbCnt) = F_MinMaxL(WkAry(1), -2 * G_MaxPageH, 2 * G_MaxPageH)
+                    G_KomaLayTb(CA_KmL_Status, A_KomaLayTbCnt) = "$位置確定済み$"
                 End If
             ElseIf InStr(1, G_K, ":") >= 1 Then
                 WkAry = Split(G_K, ":")
@@ -232,14 +232,14 @@ Partial Module Module1
                 G_KomaLayTb(G_KmL_Y, A_KomaLayTbCnt) = V_n * G_H
                 G_KomaLayTb(G_KmL_X, A_KomaLayTbCnt) = V_m * G_W
 
-                G_KomaLayTb(16, A_KomaLayTbCnt) = "$位置確定済み$"
+                G_KomaLayTb(CA_KmL_Status, A_KomaLayTbCnt) = "$位置確定済み$"
             Else
                 KNo = F_MinMaxEVal(G_K, 1, G_M * G_N)
                 ' Cell numbers count across each row, then down. With G_M=4, G_N=3, G_W=50,
                 ' G_H=80, cell 6 gives X=(5 Mod 4)*50=50 and Y=(Int(5/4) Mod 3)*80=80.
                 G_KomaLayTb(G_KmL_X, A_KomaLayTbCnt) = ((KNo - 1) Mod G_M) * G_W
                 G_KomaLayTb(G_KmL_Y, A_KomaLayTbCnt) = (Int((KNo - 1) / G_M) Mod G_N) * G_H
-                G_KomaLayTb(16, A_KomaLayTbCnt) = "$位置確定済み$"
+                G_KomaLayTb(CA_KmL_Status, A_KomaLayTbCnt) = "$位置確定済み$"
             End If
         End If
 

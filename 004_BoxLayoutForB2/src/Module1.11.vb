@@ -18,7 +18,7 @@ Partial Module Module1
     End Function
     '**************************************************************************************
     Function F_Alert(A_ErrorMsg) As Object
-        Dim G_ErrorNum, A_Dummy, A_folder As Object
+        Dim G_ErrorNum As Object
         Dim A_Msgtext, G_Title As Object
         G_ErrorNum = 0
 
@@ -94,16 +94,16 @@ Partial Module Module1
         Dim A_KomaLayTbCnt
         Dim A_isBoxchange As Object
         ' Column 1 of the box table holds the index of the box's koma in G_KomaLayTb.
-        A_KomaLayTbCnt = G_BoxLayTb(1, A_BoxLayTbCnt)
+        A_KomaLayTbCnt = G_BoxLayTb(CA_BoxKomaTNo, A_BoxLayTbCnt)
         A_isBoxchange = False
 
         'Boxサイズはコマサイズになっていて、小数点がある場合は大きくしてある
-        If G_BoxLayTb(7, A_BoxLayTbCnt) = -1 Then 'A_hantenがあったら 
-            G_BoxLayTb(7, A_BoxLayTbCnt) = G_KomaLayTb(6, A_KomaLayTbCnt) + 5
+        If G_BoxLayTb(CA_BoxWidth, A_BoxLayTbCnt) = -1 Then 'A_hantenがあったら 
+            G_BoxLayTb(CA_BoxWidth, A_BoxLayTbCnt) = G_KomaLayTb(CA_KmL_W, A_KomaLayTbCnt) + 5
             A_isBoxchange = True
         End If
-        If G_BoxLayTb(8, A_BoxLayTbCnt) = -1 Then 'A_hantenがあったら 
-            G_BoxLayTb(8, A_BoxLayTbCnt) = G_KomaLayTb(7, A_KomaLayTbCnt) + 5
+        If G_BoxLayTb(CA_BoxHeight, A_BoxLayTbCnt) = -1 Then 'A_hantenがあったら 
+            G_BoxLayTb(CA_BoxHeight, A_BoxLayTbCnt) = G_KomaLayTb(CA_KmL_H, A_KomaLayTbCnt) + 5
             A_isBoxchange = True
         End If
 
@@ -115,13 +115,9 @@ Partial Module Module1
     Function F_Exec_MakePara(ByVal A_param_file, ByVal A_work_folder, ByVal A_log_file, ByVal A_Arg())
         On Error Resume Next
         Err.Clear()
-        Dim A_ExecuteStr, A_comstr As Object
-        Dim G_runResult, A_i, A_j As Object
-        Dim A_TruePath, A_RunResult As Object
-        Dim G_item_length, A_value, G_Dummy As Object
-        Dim A_fso, A_WorkBookPath, A_oBook, A_oSheets As Object
-        Dim A_pageversion, A_bunner, A_page_version As Object
-        Dim A_debugcomstr As Object
+        Dim A_ExecuteStr As Object
+        Dim A_i As Object
+        Dim A_RunResult As Object
 
         A_ExecuteStr = F_EncWquot(G_ExeFolder & "make_lbox_para.exe") & " "
         ' Only arguments starting with /vi, /ke or /cl are passed on to the generator.
@@ -254,14 +250,14 @@ Partial Module Module1
                     If A_Mae < 1 Or A_Mae > UBound(G_BoxLayTb, 2) Then
                         Exit Do
                     Else
-                        If G_BoxLayTb(2, A_Mae) = "テキスト" Then
+                        If G_BoxLayTb(CA_FigType, A_Mae) = "テキスト" Then
                             A_CtrFnc = A_CtrFnc - 1
                             If A_CtrFnc = 0 Then
                                 ' A text box may have only one parent, so a second link to the
                                 ' same box is an error.
                                 If G_BoxLayTb(CA_BoxMumNo, A_Mae) >= 0 Then
                                     F_msg_quit("相対指定のチェーン「先」エラー（予約済み）" & vbCrLf & vbCrLf & "コマンド（チェーン先Box名=" & A_BoxName & "）" & vbCrLf & _
-                                               "現Box名（" & G_BoxLayTb(3, A_RegBoxNum))
+                                               "現Box名（" & G_BoxLayTb(CA_BoxName, A_RegBoxNum))
                                 Else
                                     ' The target's parent is set before the source is checked for
                                     ' a second child.
@@ -269,7 +265,7 @@ Partial Module Module1
                                 End If
                                 If G_BoxLayTb(CA_BoxKidNo, A_RegBoxNum) >= 0 Then
                                     F_msg_quit("相対指定のチェーン「元」エラー（２回指定）" & vbCrLf & vbCrLf & "コマンド（チェーン先Box名=" & A_BoxName & "）" & vbCrLf & _
-                                               "現Box名（" & G_BoxLayTb(3, A_RegBoxNum))
+                                               "現Box名（" & G_BoxLayTb(CA_BoxName, A_RegBoxNum))
                                     Exit Do
                                 Else
                                     G_BoxLayTb(CA_BoxKidNo, A_RegBoxNum) = A_Mae
@@ -287,8 +283,8 @@ Partial Module Module1
             A_BoxName = G_BoxLayTb(CA_BoxChain, A_RegBoxNum) 'チェーン順序
             If Len(A_BoxName) > 0 Then
                 For A_Mae = A_RegBoxNum + 1 To UBound(G_BoxLayTb, 2)
-                    If G_BoxLayTb(2, A_Mae) = "テキスト" Then
-                        If G_BoxLayTb(3, A_Mae) = A_BoxName Then
+                    If G_BoxLayTb(CA_FigType, A_Mae) = "テキスト" Then
+                        If G_BoxLayTb(CA_BoxName, A_Mae) = A_BoxName Then
                             ' The search stops at the first box with a matching name, even if it
                             ' cannot be linked.
                             If G_BoxLayTb(CA_BoxMumNo, A_Mae) < 0 And G_BoxLayTb(CA_BoxKidNo, A_RegBoxNum) < 0 Then
@@ -304,8 +300,8 @@ Partial Module Module1
                 ' A_Mae is past the upper bound only when the forward loop found no matching name.
                 If A_Mae > UBound(G_BoxLayTb, 2) Then
                     For A_Mae = A_RegBoxNum - 1 To 1 Step -1
-                        If G_BoxLayTb(2, A_Mae) = "テキスト" Then
-                            If G_BoxLayTb(3, A_Mae) = A_BoxName Then
+                        If G_BoxLayTb(CA_FigType, A_Mae) = "テキスト" Then
+                            If G_BoxLayTb(CA_BoxName, A_Mae) = A_BoxName Then
                                 If G_BoxLayTb(CA_BoxMumNo, A_Mae) < 0 And G_BoxLayTb(CA_BoxKidNo, A_RegBoxNum) < 0 Then
                                     G_BoxLayTb(CA_BoxMumNo, A_Mae) = A_RegBoxNum
                                     G_BoxLayTb(CA_BoxKidNo, A_RegBoxNum) = A_Mae

@@ -24,7 +24,7 @@ Partial Module Module1
 
         '--- 連結キーを補う ---------------------------------------------------
         For i = 1 To w_Cnt
-            w_Key = G_KomaLayTb(3, G_BoxLayTb(1, i)) '駒番号
+            w_Key = G_KomaLayTb(CA_KmL_PageNo, G_BoxLayTb(CA_BoxKomaTNo, i)) '駒番号
             ' Zero-padding to six digits makes text order match number order, e.g. piece 12 gives
             ' "P000012". Right keeps only the last six digits, so larger numbers lose their
             ' leading digits.
@@ -115,8 +115,8 @@ Partial Module Module1
         '    G_BoxInfo(,)     ﾎﾞｯｸｽ表示情報　2018/2/1
         For i = 1 To w_Cnt
             ' The sort key is the number padded to 4 digits, then the name, e.g. 7 gives "0007".
-            MySortRec(i) = Right("0000" & G_BoxInfo(1, i), 4) & vbTab     'ソートキー
-            MySortRec(i) = MySortRec(i) & G_BoxInfo(3, i)
+            MySortRec(i) = Right("0000" & G_BoxInfo(CA_BoxKomaTNo, i), 4) & vbTab     'ソートキー
+            MySortRec(i) = MySortRec(i) & G_BoxInfo(CA_BoxName, i)
             For j = 0 To 66
                 MySortRec(i) = MySortRec(i) & vbTab & G_BoxInfo(j, i)
             Next

@@ -68,13 +68,13 @@ Partial Module Module1
 		End If
 		
 		'--- 起動済みのMC-Smart文書があれば、out_b2_docと同名文書を閉じる(out_b2_docが修正中に他の文書がアクティブになるのを避けるため。)
-		Dim W_macro_array() As Object
+		Dim W_path_array() As Object
 		If G_appMCB2.Documents.Count > 0 Then
 			'起動していた文書を全てチェックし、out_b2_doc同名文書を閉じる
-			W_macro_array = Split(G_out_b2_doc, "\")
+			W_path_array = Split(G_out_b2_doc, "\")
 			' Matches on file name only, case-insensitive; for example "dir\Box.b2" gives
 			' "box.b2".
-			Doc_name = LCase(W_macro_array(UBound(W_macro_array)))
+			Doc_name = LCase(W_path_array(UBound(W_path_array)))
 			
 			For Doc_idx As Object = 0 To G_appMCB2.Documents.Count - 1
 				If LCase(G_appMCB2.Documents(CInt(Doc_idx)).Name) = Doc_name Then
@@ -90,8 +90,8 @@ Partial Module Module1
 		
 		
 		'--- out_b2_docが既に起動済みかどうかを調べる
-		W_macro_array = Split(G_out_b2_doc, "\")
-		Doc_name = W_macro_array(UBound(W_macro_array))
+		W_path_array = Split(G_out_b2_doc, "\")
+		Doc_name = W_path_array(UBound(W_path_array))
 		Doc_exist = 0
 		If G_appMCB2.Documents.Count > 0 Then
 			For Doc_idx As Object = 0 To G_appMCB2.Documents.Count - 1

@@ -16,23 +16,23 @@ Function F_GetPageInfo_DelBox()
     i = 1
     ' Rows hold master name, section, top, bottom, left and right. Column 0 stays unused because
     ' pages are numbered from 1.
-    ReDim Preserve G_PageInfoTbl(5, G_B2Doc.Count)
+    ReDim Preserve G_PageInfoTbl(CA_STblSize, G_B2Doc.Count)
     b = 0
 
     For i = 1 To G_B2Doc.Count
 
-        G_PageInfoTbl(0, i) = G_B2Doc.PageStructure.GetMasterName(i)
-        G_PageInfoTbl(1, i) = G_B2Doc.PageStructure.GetSection(i)
+        G_PageInfoTbl(CA_MstName, i) = G_B2Doc.PageStructure.GetMasterName(i)
+        G_PageInfoTbl(CA_SecName, i) = G_B2Doc.PageStructure.GetSection(i)
 
-        oPage = G_B2Doc.MasterPages(G_PageInfoTbl(0, i))
+        oPage = G_B2Doc.MasterPages(G_PageInfoTbl(CA_MstName, i))
 
-        G_PageInfoTbl(2, i) = oPage.Top
+        G_PageInfoTbl(CA_YS, i) = oPage.Top
         ' Rows 3 and 5 turn the master's Bottom and Right into positions from the top and left
         ' edges, so figure edges can be compared with them directly.
-        G_PageInfoTbl(3, i) = G_B2Doc.PageH - oPage.Bottom
+        G_PageInfoTbl(CA_YE, i) = G_B2Doc.PageH - oPage.Bottom
 
-        G_PageInfoTbl(4, i) = oPage.Left
-        G_PageInfoTbl(5, i) = G_B2Doc.PageW - oPage.Right
+        G_PageInfoTbl(CA_XS, i) = oPage.Left
+        G_PageInfoTbl(CA_XE, i) = G_B2Doc.PageW - oPage.Right
 
         '当該ページが見開きページのとき、右ページのXs,Xe
         If oPage.IsMihiraki = True Then
@@ -40,18 +40,18 @@ Function F_GetPageInfo_DelBox()
             ' With Toji set, even pages are right pages; without it, odd pages are. A right page
             ' mirrors the master: with PageW 210, Left 20 and Right 15, Xs becomes 15 and Xe 195.
             If (G_B2Doc.Toji = True And Page_w = 0) Or (G_B2Doc.Toji = False And Page_w = 1) Then
-                G_PageInfoTbl(4, i) = oPage.Right
-                G_PageInfoTbl(5, i) = G_B2Doc.PageW - oPage.Left
+                G_PageInfoTbl(CA_XS, i) = oPage.Right
+                G_PageInfoTbl(CA_XE, i) = G_B2Doc.PageW - oPage.Left
             End If
         End If
 
-        If G_PageInfoTbl(1, i) = G_b2_section Then
-            G_b2_master = G_PageInfoTbl(0, i)
-            G_PageY = G_PageInfoTbl(2, i)
+        If G_PageInfoTbl(CA_SecName, i) = G_b2_section Then
+            G_b2_master = G_PageInfoTbl(CA_MstName, i)
+            G_PageY = G_PageInfoTbl(CA_YS, i)
             ' Both offsets stay equal unless the master is a spread. Each page in the section
             ' overwrites them, so the last page wins.
-            G_KisuuPageX = G_PageInfoTbl(4, i)
-            G_GusuuPageX = G_PageInfoTbl(4, i)
+            G_KisuuPageX = G_PageInfoTbl(CA_XS, i)
+            G_GusuuPageX = G_PageInfoTbl(CA_XS, i)
 
             b = b + 1
 
@@ -83,11 +83,11 @@ Function F_GetPageInfo_DelBox()
 
                         ' Only figures lying wholly inside the text area are removed; any that
                         ' reach into a margin are kept.
-                        If oFig.Top >= G_PageInfoTbl(2, i) And oFig.Bottom <= G_PageInfoTbl(3, i) And _
-                         oFig.Left2 >= G_PageInfoTbl(4, i) And oFig.Right2 <= G_PageInfoTbl(5, i) Then
+                        If oFig.Top >= G_PageInfoTbl(CA_YS, i) And oFig.Bottom <= G_PageInfoTbl(CA_YE, i) And _
+                         oFig.Left2 >= G_PageInfoTbl(CA_XS, i) And oFig.Right2 <= G_PageInfoTbl(CA_XE, i) Then
 
                             F_LogOut("台紙Box削除（Nombre, Xs,Ys,Xe,Ye）=（" & i & "," & oFig.Left2 & "," & oFig.Top & "," & oFig.Right2 & "," & oFig.Bottom & "）")
-                            F_LogOut("台紙Box削除（Nombre, PAGE       ）=（" & i & "," & G_PageInfoTbl(4, i) & "," & G_PageInfoTbl(2, i) & "," & G_PageInfoTbl(5, i) & "," & G_PageInfoTbl(3, i) & "）")
+                            F_LogOut("台紙Box削除（Nombre, PAGE       ）=（" & i & "," & G_PageInfoTbl(CA_XS, i) & "," & G_PageInfoTbl(CA_YS, i) & "," & G_PageInfoTbl(CA_XE, i) & "," & G_PageInfoTbl(CA_YE, i) & "）")
                             .Figures.Remove(Vo)
 
                         End If
@@ -114,9 +114,8 @@ Function F_ImportHonbun()
     Err.Clear()
 
     If G_HonbunText <> "" Then
-        ' Mode 2 with create set and format -1 overwrites the file or creates it, written as
-        ' Unicode.
-        G_WorkF = G_fso.OpenTextFile(G_MainTxtF, 2, True, -1)
+        ' With create set this overwrites the file or creates it.
+        G_WorkF = G_fso.OpenTextFile(G_MainTxtF, ForWriting, True, C_Unicode)
 
         If Err.Number <> 0 Then
             F_msg_quit("エラー番号 " & Err.Number & " (G_MainTxtF=" & G_MainTxtF & ")" & Err.Description)

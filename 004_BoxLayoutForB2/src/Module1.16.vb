@@ -19,18 +19,18 @@ Partial Module Module1
         ' Column 0 serves only as the previous column for column 1. Each run of equal rows 0 and 1
         ' writes one "P" line with its page count.
         For w_LoopPtr = 1 To UBound(G_PageInfoTbl, 2)
-            w_section = G_PageInfoTbl(1, w_LoopPtr)
+            w_section = G_PageInfoTbl(CA_SecName, w_LoopPtr)
             If w_section = G_b2_section Then
                 Exit For
-            ElseIf G_PageInfoTbl(0, w_LoopPtr) = G_PageInfoTbl(0, w_LoopPtr - 1) And _
-                G_PageInfoTbl(1, w_LoopPtr) = G_PageInfoTbl(1, w_LoopPtr - 1) Then
+            ElseIf G_PageInfoTbl(CA_MstName, w_LoopPtr) = G_PageInfoTbl(CA_MstName, w_LoopPtr - 1) And _
+                G_PageInfoTbl(CA_SecName, w_LoopPtr) = G_PageInfoTbl(CA_SecName, w_LoopPtr - 1) Then
                 w_startpg = w_startpg + 1
             Else
                 If w_LoopPtr > 1 Then
                     G_WorkF.Write("P" & vbTab & w_startpg & vbTab)
                     '--- section  ---
-                    G_WorkF.Write(Chr(34) & G_PageInfoTbl(0, w_LoopPtr - 1) & Chr(34) & vbTab)
-                    G_WorkF.Write(Chr(34) & G_PageInfoTbl(1, w_LoopPtr - 1) & Chr(34) & vbCrLf)
+                    G_WorkF.Write(Chr(34) & G_PageInfoTbl(CA_MstName, w_LoopPtr - 1) & Chr(34) & vbTab)
+                    G_WorkF.Write(Chr(34) & G_PageInfoTbl(CA_SecName, w_LoopPtr - 1) & Chr(34) & vbCrLf)
                     w_startpg = 1
                 End If
             End If
@@ -41,8 +41,8 @@ Partial Module Module1
         If w_LoopPtr > 1 Then
             G_WorkF.Write("P" & vbTab & w_startpg & vbTab)
             '--- section  ---
-            G_WorkF.Write(Chr(34) & G_PageInfoTbl(0, w_LoopPtr - 1) & Chr(34) & vbTab)
-            G_WorkF.Write(Chr(34) & G_PageInfoTbl(1, w_LoopPtr - 1) & Chr(34) & vbCrLf)
+            G_WorkF.Write(Chr(34) & G_PageInfoTbl(CA_MstName, w_LoopPtr - 1) & Chr(34) & vbTab)
+            G_WorkF.Write(Chr(34) & G_PageInfoTbl(CA_SecName, w_LoopPtr - 1) & Chr(34) & vbCrLf)
         End If
 
         If w_LoopPtr > 1 Then
@@ -69,9 +69,9 @@ Partial Module Module1
         i3 = False
         ' Finds the first column after the contiguous run of the target section.
         For w_LoopPtr = 1 To UBound(G_PageInfoTbl, 2)
-            If G_PageInfoTbl(1, w_LoopPtr) = G_b2_section Then
+            If G_PageInfoTbl(CA_SecName, w_LoopPtr) = G_b2_section Then
                 i3 = True
-            ElseIf i3 = True And G_PageInfoTbl(1, w_LoopPtr) <> G_b2_section Then
+            ElseIf i3 = True And G_PageInfoTbl(CA_SecName, w_LoopPtr) <> G_b2_section Then
                 Exit For
             End If
         Next
@@ -80,25 +80,25 @@ Partial Module Module1
         w_startpg = 1
         ' If the target is missing or last, this loop does not run, and the function returns 0.
         For w_LoopPtr = EndPtr To UBound(G_PageInfoTbl, 2)
-            If G_PageInfoTbl(0, w_LoopPtr) = G_PageInfoTbl(0, w_LoopPtr - 1) And _
-                G_PageInfoTbl(1, w_LoopPtr) = G_PageInfoTbl(1, w_LoopPtr - 1) Then
+            If G_PageInfoTbl(CA_MstName, w_LoopPtr) = G_PageInfoTbl(CA_MstName, w_LoopPtr - 1) And _
+                G_PageInfoTbl(CA_SecName, w_LoopPtr) = G_PageInfoTbl(CA_SecName, w_LoopPtr - 1) Then
                 w_startpg = w_startpg + 1
             Else
                 If w_LoopPtr > EndPtr Then
                     G_WorkF.Write("P" & vbTab & w_startpg & vbTab)
                     '--- section  ---
-                    G_WorkF.Write(Chr(34) & G_PageInfoTbl(0, w_LoopPtr - 1) & Chr(34) & vbTab)
-                    G_WorkF.Write(Chr(34) & G_PageInfoTbl(1, w_LoopPtr - 1) & Chr(34) & vbCrLf)
+                    G_WorkF.Write(Chr(34) & G_PageInfoTbl(CA_MstName, w_LoopPtr - 1) & Chr(34) & vbTab)
+                    G_WorkF.Write(Chr(34) & G_PageInfoTbl(CA_SecName, w_LoopPtr - 1) & Chr(34) & vbCrLf)
                     w_startpg = 1
                 End If
             End If
         Next
         ' A trailing run whose section is empty is not written.
-        If w_LoopPtr > EndPtr And G_PageInfoTbl(1, w_LoopPtr - 1) <> "" Then
+        If w_LoopPtr > EndPtr And G_PageInfoTbl(CA_SecName, w_LoopPtr - 1) <> "" Then
             G_WorkF.Write("P" & vbTab & w_startpg & vbTab)
             '--- section  ---
-            G_WorkF.Write(Chr(34) & G_PageInfoTbl(0, w_LoopPtr - 1) & Chr(34) & vbTab)
-            G_WorkF.Write(Chr(34) & G_PageInfoTbl(1, w_LoopPtr - 1) & Chr(34) & vbCrLf)
+            G_WorkF.Write(Chr(34) & G_PageInfoTbl(CA_MstName, w_LoopPtr - 1) & Chr(34) & vbTab)
+            G_WorkF.Write(Chr(34) & G_PageInfoTbl(CA_SecName, w_LoopPtr - 1) & Chr(34) & vbCrLf)
         End If
 
         ' Unlike the pre-section output, "#" is always written here.
@@ -156,8 +156,8 @@ Partial Module Module1
         Dim w_rot
         Dim w_wi
         Dim w_he
-        Dim W_DD As Double = 3.141592653589793
-        Dim w_wika
+        Dim W_PI As Double = 3.141592653589793
+        Dim w_wi2
         Dim w_he2
         Dim w_offX, w_offY
 
@@ -165,10 +165,10 @@ Partial Module Module1
             ' This must run before columns 5 to 8 of the row are read.
             Call F_Return2RealBoxSize(w_LoopPtr)
             w_rot = G_BoxLayTb(CA_BoxFigRotate, w_LoopPtr)
-            w_offX = G_BoxLayTb(5, w_LoopPtr)
-            w_offY = G_BoxLayTb(6, w_LoopPtr)
-            w_wi = G_BoxLayTb(7, w_LoopPtr)
-            w_he = G_BoxLayTb(8, w_LoopPtr)
+            w_offX = G_BoxLayTb(CA_BoxOffX, w_LoopPtr)
+            w_offY = G_BoxLayTb(CA_BoxOffY, w_LoopPtr)
+            w_wi = G_BoxLayTb(CA_BoxWidth, w_LoopPtr)
+            w_he = G_BoxLayTb(CA_BoxHeight, w_LoopPtr)
             ' Unrotated boxes are copied unrounded, while rotated ones are rounded by CLng.
             If w_rot = 0 Then
                 G_BoxLayTb(CA_BoxOffX_old, w_LoopPtr) = w_offX
@@ -178,14 +178,14 @@ Partial Module Module1
                 GoTo NextLoop
             End If
             ' Degrees become radians with the sign flipped, so 90 becomes -π/2.
-            w_rot = -1 * W_DD * w_rot / 180
+            w_rot = -1 * W_PI * w_rot / 180
             ' The box bounding the rotated one. Example: width 100, height 50, rotation 90 give 50
             ' here and 100 below, so the upright box is 50 wide and 100 high.
-            w_wika = Math.Abs(w_wi * Math.Cos(w_rot)) + Math.Abs(w_he * Math.Sin(w_rot))
+            w_wi2 = Math.Abs(w_wi * Math.Cos(w_rot)) + Math.Abs(w_he * Math.Sin(w_rot))
             w_he2 = Math.Abs(w_wi * Math.Sin(w_rot)) + Math.Abs(w_he * Math.Cos(w_rot))
             ' Both extents are positive already; the checks below leave them as they are.
-            If w_wika < 0 Then
-                w_wika = 0 - w_wika
+            If w_wi2 < 0 Then
+                w_wi2 = 0 - w_wi2
             End If
             If w_he2 < 0 Then
                 w_he2 = 0 - w_he2
@@ -195,11 +195,11 @@ Partial Module Module1
 
             ' The offset moves by half the size change, so the box keeps its centre. Example: offX
             ' 10, width 100 to 50 gives 35.
-            w_offXX = w_offX + (w_wi - w_wika) / 2
+            w_offXX = w_offX + (w_wi - w_wi2) / 2
             w_offYY = w_offY + (w_he - w_he2) / 2
             G_BoxLayTb(CA_BoxOffX_old, w_LoopPtr) = CLng(w_offXX)
             G_BoxLayTb(CA_BoxOffY_old, w_LoopPtr) = CLng(w_offYY)
-            G_BoxLayTb(CA_BoxWidth_old, w_LoopPtr) = CLng(w_wika)
+            G_BoxLayTb(CA_BoxWidth_old, w_LoopPtr) = CLng(w_wi2)
             G_BoxLayTb(CA_BoxHeight_old, w_LoopPtr) = CLng(w_he2)
 NextLoop:
         Next
@@ -261,12 +261,12 @@ NextLoop:
 
         If A_Msg <> "" Then
             Dim w_msg As String
-            Dim w_goukaku As String
+            Dim w_args As String
             w_msg = Replace(A_Msg, vbCrLf, "\n")
             Call F_LogOut("★ " & w_msg & " ★")
             w_msg = Replace(w_msg, " ", "&sp:") ' ※&sp;だとファイル名変換後にsemicolonが残ってしまう
-            w_goukaku = " /t:MXP&sp:コマ割り処理 /m:" & w_msg
-            G_ProcObj = Process.Start(G_ExeMsgBox, w_goukaku)
+            w_args = " /t:MXP&sp:コマ割り処理 /m:" & w_msg
+            G_ProcObj = Process.Start(G_ExeMsgBox, w_args)
         End If
 
         ' This clears errors such as killing a process that has already exited.
@@ -279,8 +279,8 @@ NextLoop:
         F_Reduce_KomaHW = 0
         For i = 1 To UBound(G_KomaLayTb, 2)
             ' Each call takes 5 more, and a value of 3 becomes -2.
-            If G_KomaLayTb(6, i) > 0 Then G_KomaLayTb(6, i) = G_KomaLayTb(6, i) - 5
-            If G_KomaLayTb(7, i) > 0 Then G_KomaLayTb(7, i) = G_KomaLayTb(7, i) - 5
+            If G_KomaLayTb(CA_KmL_W, i) > 0 Then G_KomaLayTb(CA_KmL_W, i) = G_KomaLayTb(CA_KmL_W, i) - 5
+            If G_KomaLayTb(CA_KmL_H, i) > 0 Then G_KomaLayTb(CA_KmL_H, i) = G_KomaLayTb(CA_KmL_H, i) - 5
         Next
     End Function
 End Module

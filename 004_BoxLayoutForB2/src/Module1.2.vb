@@ -24,23 +24,23 @@ Partial Module Module1
         Dim PageFlame As Boolean
         Dim str As String
         Dim G_Docu_AreaNo, G_PageAreaNo, G_saved_PageNo As Integer
-        Dim tmp_combo, tmp_mename, tmp_speed, tmp_type As Object
+        Dim tmp_pageno, tmp_boxname, tmp_komaname, tmp_type As Object
         Dim Pre_Section, Post_Section, ShizenKaiPage, LayoutPageNum, SectionStartPageNo As Object
         Dim MaxPage As Integer
         Dim G_BoxDelFlag As Boolean
         Dim OldPageNum, lastDanNo, G_IniPageNo, G_IniBoxNo, G_IniKomaNo As Integer
-        Dim Me_IsHead, OtherSecPageNo, tmpOldFigX As Object
+        Dim IsPageHead, OtherSecPageNo, tmpOldFigX As Object
         Dim G_KomaLayTblCnt, G_BoxLayTblCnt, lastTopleftFigXPlus As Integer
-        Dim area_serial, RecordX, RecordY, Yoko_Komi, fg_mumoku, fg_kidoku, JyoukyouNO, DelResult As Object
+        Dim area_serial, RecordX, RecordY, Yoko_Komi, MumBoxNo, KidBoxNo, JyoukyouNO, DelResult As Object
 
         '-- Boxタイプのテーブルへ突っ込み--
-        BoxTypeTb(0) = 1
-        BoxTypeTb(1) = 1
-        BoxTypeTb(4) = 1
-        BoxTypeTb(11) = 1
-        BoxTypeTb(14) = 1
-        BoxTypeTb(15) = 1
-        BoxTypeTb(16) = 1
+        BoxTypeTb(CA_BoxPgTNo) = 1
+        BoxTypeTb(CA_BoxKomaTNo) = 1
+        BoxTypeTb(CA_FigShape) = 1
+        BoxTypeTb(CA_BoxLineColorShade) = 1
+        BoxTypeTb(CA_BoxPaintColorShade) = 1
+        BoxTypeTb(CA_BoxAroundType) = 1
+        BoxTypeTb(CA_BoxTurnType) = 1
         BoxTypeTb(CA_BoxFigRotate) = 1
         BoxTypeTb(CA_BoxDanNum) = 1
         BoxTypeTb(CA_BoxRateW) = 1
@@ -52,15 +52,15 @@ Partial Module Module1
         BoxTypeTb(CA_DocuAreaNo) = 1
         BoxTypeTb(CA_PageAreaNo) = 1
 
-        BoxTypeTb(5) = 2
-        BoxTypeTb(6) = 2
-        BoxTypeTb(7) = 2
-        BoxTypeTb(8) = 2
+        BoxTypeTb(CA_BoxOffX) = 2
+        BoxTypeTb(CA_BoxOffY) = 2
+        BoxTypeTb(CA_BoxWidth) = 2
+        BoxTypeTb(CA_BoxHeight) = 2
         BoxTypeTb(CA_BoxOffX_old) = 2
         BoxTypeTb(CA_BoxOffY_old) = 2
         BoxTypeTb(CA_BoxWidth_old) = 2
         BoxTypeTb(CA_BoxHeight_old) = 2
-        BoxTypeTb(12) = 2
+        BoxTypeTb(CA_BoxLineThick) = 2
         BoxTypeTb(CA_BoxAkiOutTop) = 2
         BoxTypeTb(CA_BoxAkiOutBottom) = 2
         BoxTypeTb(CA_BoxAkiOutLeft) = 2
@@ -84,13 +84,13 @@ Partial Module Module1
 
         ' Later assignments overwrite earlier ones, so if a CA_ constant equals one of the literal
         ' indexes, the group assigned last decides its type.
-        BoxTypeTb(2) = 0
-        BoxTypeTb(3) = 0
+        BoxTypeTb(CA_FigType) = 0
+        BoxTypeTb(CA_BoxName) = 0
         BoxTypeTb(CA_BoxFigID) = 0
-        BoxTypeTb(66) = 0
-        BoxTypeTb(9) = 0
-        BoxTypeTb(10) = 0
-        BoxTypeTb(13) = 0
+        BoxTypeTb(CA_BoxFigName) = 0
+        BoxTypeTb(CA_BoxLineID) = 0
+        BoxTypeTb(CA_BoxLineColorID) = 0
+        BoxTypeTb(CA_BoxPaintColor) = 0
         BoxTypeTb(CA_BoxFontName) = 0
         BoxTypeTb(CA_BoxCompDir) = 0
         BoxTypeTb(CA_BoxKumiMode) = 0
@@ -302,9 +302,9 @@ Partial Module Module1
 
         On Error Resume Next
         Err.Clear()
-        ' Mode 1 reads. The third argument creates a missing file, so a wrong path gives an empty
+        ' The third argument creates a missing file, so a wrong path gives an empty
         ' read rather than an error, and the fourth opens the file as Unicode.
-        ParaF = G_fso.OpenTextFile(G_param_file, 1, True, True)   '-- 念の為オープンリトライ付き
+        ParaF = G_fso.OpenTextFile(G_param_file, ForReading, True, True)   '-- 念の為オープンリトライ付き
         If Err.Number <> 0 Then
             F_msg_quit("エラー番号 " & Err.Number & " (G_param_file=" & G_param_file & ")" & Err.Description)
         End If
@@ -412,7 +412,7 @@ Partial Module Module1
         Err.Clear()
         ' Same open mode as the definition file: a missing tagged text file is created empty and
         ' read as Unicode.
-        TagF = G_fso.OpenTextFile(G_TagTextFile, 1, True, True)   '-- 念の為オープンリトライ付き
+        TagF = G_fso.OpenTextFile(G_TagTextFile, ForReading, True, True)   '-- 念の為オープンリトライ付き
         If Err.Number <> 0 Then
             F_msg_quit("エラー番号 " & Err.Number & " (G_TagTextFile=" & G_TagTextFile & ")" & Err.Description)
         End If
@@ -438,39 +438,39 @@ Partial Module Module1
             F_Split_ParameterToBuffer(TaggedText)
 
             '-- 3) コマの追加
-            If G_KomaLayLine(10) <> "" Then
+            If G_KomaLayLine(CA_KmL_KomaName) <> "" Then
                 ' Order matters on a new koma. The koma row is added first. The pending text of
                 ' the current box row is then flushed while G_BoxLayTbCnt still points at it, and
                 ' only then does the box counter move to the new koma's rows. Moving the counter
                 ' first would file that text under the wrong box.
-                G_KomaLayTbCnt = F_Extend_KomaLayTbl(G_KomaLayLine(10))
+                G_KomaLayTbCnt = F_Extend_KomaLayTbl(G_KomaLayLine(CA_KmL_KomaName))
                 F_SaveText_BoxLayTb(G_BoxLayTbCnt)
                 G_BoxLayTbCnt = F_Extend_BoxLayTbl(G_KomaLayTbCnt)
             End If
 
             '-- 3-2)Box有り情報かFalse設定もしくは新Box追加
-            If G_BoxLayLine(3) = "￥全Ｂｏｘ￥" Then
+            If G_BoxLayLine(CA_BoxName) = "￥全Ｂｏｘ￥" Then
                 ' The marker "￥全Ｂｏｘ￥" flags every box row of the current koma (column 1) for
                 ' output without moving the box counter.
                 For n = 1 To UBound(G_BoxLayTb, 2)
-                    If G_BoxLayTb(1, n) = G_KomaLayTbCnt Then
+                    If G_BoxLayTb(CA_BoxKomaTNo, n) = G_KomaLayTbCnt Then
                         G_BoxLayTb(CA_BoxOutputFlag, n) = True
                     End If
                 Next n
-            ElseIf G_BoxLayLine(3) <> "" Then
+            ElseIf G_BoxLayLine(CA_BoxName) <> "" Then
                 ' Same rule for a named box: flush the current box's text before F_Find_BoxLayTbl
                 ' repoints the counter. The lookup is scoped to the current koma, so the same box
                 ' name under another koma is a different row.
                 F_SaveText_BoxLayTb(G_BoxLayTbCnt)
-                G_BoxLayTbCnt = F_Find_BoxLayTbl(G_KomaLayTbCnt, G_BoxLayLine(3))
+                G_BoxLayTbCnt = F_Find_BoxLayTbl(G_KomaLayTbCnt, G_BoxLayLine(CA_BoxName))
                 G_BoxLayTb(CA_BoxOutputFlag, G_BoxLayTbCnt) = True
             End If
 
 
             If G_KomaLayTbCnt = 0 Then
                 '-- 3-3)コマ割り用頁数更新
-                If G_KomaLayLine(2) <> "" Then
-                    G_PageInfo(11, G_PageInfoTblNo) = G_KomaLayLine(2)
+                If G_KomaLayLine(CA_KmL_LayoutDir) <> "" Then
+                    G_PageInfo(CA_PgLayDir, G_PageInfoTblNo) = G_KomaLayLine(CA_KmL_LayoutDir)
                 End If
             End If
 
@@ -498,12 +498,12 @@ Partial Module Module1
         ' below 1 becomes 0, and a missing alignment defaults to "格子".
         For KomaLayTblCnt = 1 To UBound(G_KomaLayTb, 2)
             G_KomaLayTbCnt = KomaLayTblCnt
-            GyouRemain = G_KomaLayTb(3, G_KomaLayTbCnt - 1)
-            KomaKey = G_KomaLayTb(11, G_KomaLayTbCnt - 1)
+            GyouRemain = G_KomaLayTb(CA_KmL_PageNo, G_KomaLayTbCnt - 1)
+            KomaKey = G_KomaLayTb(CA_Kml_Align, G_KomaLayTbCnt - 1)
             If GyouRemain < 1 Then GyouRemain = 0 '行頭コマなら０
             If KomaKey = "" Then KomaKey = "格子"  '初期設定
-            If G_KomaLayTb(3, G_KomaLayTbCnt) = 0 Then G_KomaLayTb(3, G_KomaLayTbCnt) = GyouRemain
-            If G_KomaLayTb(11, G_KomaLayTbCnt) = "" Then G_KomaLayTb(11, G_KomaLayTbCnt) = KomaKey
+            If G_KomaLayTb(CA_KmL_PageNo, G_KomaLayTbCnt) = 0 Then G_KomaLayTb(CA_KmL_PageNo, G_KomaLayTbCnt) = GyouRemain
+            If G_KomaLayTb(CA_Kml_Align, G_KomaLayTbCnt) = "" Then G_KomaLayTb(CA_Kml_Align, G_KomaLayTbCnt) = KomaKey
         Next KomaLayTblCnt
 
         '-----------------------------------------------------------------------------------------
@@ -517,7 +517,7 @@ Partial Module Module1
         ' forced.
         Do
             ' 座標位置がすでに設定されているコマでは飛ばす
-            Do While G_KomaLayTb(16, n) = "$位置確定済み$" Or IsNothing(G_KomaLayTb(6, n)) = True
+            Do While G_KomaLayTb(CA_KmL_Status, n) = "$位置確定済み$" Or IsNothing(G_KomaLayTb(CA_KmL_W, n)) = True
                 n += 1
                 If n > UBound(G_KomaLayTb, 2) Then Exit Do
             Loop
@@ -528,7 +528,7 @@ Partial Module Module1
             SetTmpArrayNo4TateGumi(n)
 
             ' A non-empty column 13 restarts the search from 0,0 for this koma.
-            If G_KomaLayTb(13, n) <> "" Then    '折り返し設定コマの場合
+            If G_KomaLayTb(CA_KmL_KaiPage, n) <> "" Then    '折り返し設定コマの場合
                 Comp_to_EndX = 0 : Comp_to_EndY = 0                                    ' 折り返し後。x,yレジスタクリア
             End If
 
@@ -537,7 +537,7 @@ Partial Module Module1
             F_QuitIfError("配置可能空間検索1")                                                ' Error の場合は終了
             '-- 空き無，もしくはスペースX値 <> End_X or スペースY値 <> End_Y の場合にはコマ位置を修正・・・
             '-- F_KomaJust(汲残，スペースY) をコールして確定してからもう一度空き検索 ----
-            If G_KomaLayTb(11, n) = "均等" And (Comp_to_EndX <> CompXY(0) Or Comp_to_EndY <> CompXY(1)) Then
+            If G_KomaLayTb(CA_Kml_Align, n) = "均等" And (Comp_to_EndX <> CompXY(0) Or Comp_to_EndY <> CompXY(1)) Then
                 '-- 残り汲み幅を均等割りで再セット
                 F_KomaJust(GyouRemain, Comp_to_EndY)
                 ' Even spacing changes the row, so the search is repeated to make CompXY reflect
@@ -551,13 +551,13 @@ Partial Module Module1
             If CompXY(2) > 0 Then
 
                 ' 空があった場合
-                If G_KomaLayTb(11, n) = "均等" Then
+                If G_KomaLayTb(CA_Kml_Align, n) = "均等" Then
                     '-- 均等割りで配置できると判断した場合
                     G_KomaLayTb(G_KmL_X, n) = CompXY(0)
                     G_KomaLayTb(G_KmL_Y, n) = CompXY(1)      '-- コマ位置を保存。
                     ' The skip test checks only the confirmed status, so a row with this
                     ' provisional status is not treated as placed there.
-                    G_KomaLayTb(16, n) = "$均等用暫定位置$"
+                    G_KomaLayTb(CA_KmL_Status, n) = "$均等用暫定位置$"
                     ' Example: free width 300 and koma width 120 leave GyouRemain 180 for the next
                     ' even-spacing call.
                     GyouRemain = CompXY(2) - G_KomaLayTb(G_KmL_W, n)
@@ -565,7 +565,7 @@ Partial Module Module1
                     '-- 通常のコマ（均等割りでない）場合、コマ位置を確定。
                     G_KomaLayTb(G_KmL_X, n) = CompXY(0)
                     G_KomaLayTb(G_KmL_Y, n) = CompXY(1)      '-- コマ位置を保存。
-                    G_KomaLayTb(16, n) = "$位置確定済み$"
+                    G_KomaLayTb(CA_KmL_Status, n) = "$位置確定済み$"
                 End If
 
                 ' The next search starts at this koma's right edge on the same row.
@@ -573,7 +573,7 @@ Partial Module Module1
                 Comp_to_EndY = CompXY(1)
 
                 ' 折り返し有り
-                BoxTagNo = G_KomaLayTb(12, n)
+                BoxTagNo = G_KomaLayTb(CA_KmL_LF_Suu, n)
 
                 If IsNothing(BoxTagNo) Then
                     str = ""
@@ -585,7 +585,7 @@ Partial Module Module1
                     '-- 折り返し設定なしはここで終了 -----
                 Else
                     ' 折り返しのある場合、均等割りの場合、コマ位置を再度修正。
-                    If G_KomaLayTb(11, n) = "均等" Then
+                    If G_KomaLayTb(CA_Kml_Align, n) = "均等" Then
                         '-- 均等割りで配置できると判断した場合
                         F_KomaJust(GyouRemain, G_KomaLayTb(G_KmL_Y, n))
                         F_FixKomaPos()
@@ -596,7 +596,7 @@ Partial Module Module1
                     ' Column 12 multiplies the grid height of this koma's page definition, and the
                     ' search restarts at X 0. Example: grid height 50 and value 2 move Y down by
                     ' 100. A negative value can pull Y back only as far as 0.
-                    Comp_to_EndY = Comp_to_EndY + G_PageInfo(G_PgGridH, G_KomaLayTb(15, n)) * BoxTagNo
+                    Comp_to_EndY = Comp_to_EndY + G_PageInfo(G_PgGridH, G_KomaLayTb(CA_KmL_PgTNo, n)) * BoxTagNo
 
                     If Comp_to_EndY < 0 Then Comp_to_EndY = 0
                 End If
@@ -620,7 +620,7 @@ Partial Module Module1
                     ' and confirmed instead of adding more pages. n is not advanced; the skip test
                     ' passes over the row on the next turn.
                     G_KomaLayTb(G_KmL_Y, n) = 0      '-- コマ位置を保存。
-                    G_KomaLayTb(16, n) = "$位置確定済み$"
+                    G_KomaLayTb(CA_KmL_Status, n) = "$位置確定済み$"
                     PageFlame = False
                 Else
                     '------------------------------------------
@@ -637,7 +637,7 @@ Partial Module Module1
                     Comp_to_EndY = 0
                     '-----------------------------------------
                     ' 上段／下段 判定
-                    TmpArr = G_KomaLayTb(3, n) Mod 2
+                    TmpArr = G_KomaLayTb(CA_KmL_PageNo, n) Mod 2
                     PageFlame = False
 
                     If G_Toji = "右綴じ" And TmpArr = 1 Then
@@ -652,7 +652,7 @@ Partial Module Module1
                     ' the run.
                     If RenumPageSuu > 0 Then
                         '-- 頁追加成功
-                        If G_KomaLayTb(3, n) <= 10000 Then
+                        If G_KomaLayTb(CA_KmL_PageNo, n) <= 10000 Then
                         Else
                             ' 規定頁数( 10000 )を越えた場合、エラー終了
                             F_msg_quit("頁配置エラー（10,000ページ超過）。エラー終了")
@@ -719,9 +719,9 @@ Partial Module Module1
 
         On Error Resume Next
         Err.Clear()
-        ' Mode 2 truncates or creates the file. With no format argument it is written in the
+        ' Writing truncates or creates the file. With no format argument it is written in the
         ' default non-Unicode format, unlike the debug VBS, which is opened as Unicode.
-        G_WorkF = G_fso.OpenTextFile(G_WorkDatF, 2, True) ' 初期化をした上で、データ格納ファイルを開ける
+        G_WorkF = G_fso.OpenTextFile(G_WorkDatF, ForWriting, True) ' 初期化をした上で、データ格納ファイルを開ける
         If Err.Number <> 0 Then
             F_msg_quit("エラー番号 " & Err.Number & " (G_WorkDatF=" & G_WorkDatF & ")" & Err.Description)
         End If
@@ -845,7 +845,7 @@ Partial Module Module1
 
         ' Opened for writing like the dump, replacing any previous script. ExecuteMyScript reads
         ' this file only after it is closed at the end of the page section.
-        G_WorkF = G_fso.OpenTextFile(G_BoxTxtF, 2, True) ' 初期化をした上で、データ格納ファイルを開ける
+        G_WorkF = G_fso.OpenTextFile(G_BoxTxtF, ForWriting, True) ' 初期化をした上で、データ格納ファイルを開ける
         If Err.Number <> 0 Then
             F_msg_quit("エラー番号 " & Err.Number & " (G_BoxTxtF=" & G_BoxTxtF & ")" & Err.Description)
         End If
@@ -888,7 +888,7 @@ Partial Module Module1
             G_BoxLayTbCnt = i
             ' Only named box rows are numbered and defined here. The output flag is not checked,
             ' so a box not flagged for output still gets an area definition.
-            If G_BoxLayTb(3, G_BoxLayTbCnt) <> "" Then
+            If G_BoxLayTb(CA_BoxName, G_BoxLayTbCnt) <> "" Then
                 G_Docu_AreaNo = G_Docu_AreaNo + 1
                 G_BoxLayTb(CA_DocuAreaNo, G_BoxLayTbCnt) = G_Docu_AreaNo        '-- エリア番号（MC-Smart用　連番）
 
@@ -896,9 +896,9 @@ Partial Module Module1
                 ' that of the previous numbered box, so it assumes rows grouped by page. Example:
                 ' boxes on pages 1,1,2,2,2 get 1,2,1,2,3, while the document serial runs 1 to 5.
                 ' The link columns in the page section refer to these per-page numbers.
-                tmp_combo = G_KomaLayTb(3, G_BoxLayTb(1, G_BoxLayTbCnt))
-                If G_saved_PageNo <> tmp_combo Then
-                    G_saved_PageNo = tmp_combo
+                tmp_pageno = G_KomaLayTb(CA_KmL_PageNo, G_BoxLayTb(CA_BoxKomaTNo, G_BoxLayTbCnt))
+                If G_saved_PageNo <> tmp_pageno Then
+                    G_saved_PageNo = tmp_pageno
                     G_PageAreaNo = 1
                 Else
                     G_PageAreaNo = G_PageAreaNo + 1
@@ -909,12 +909,12 @@ Partial Module Module1
                 G_WorkF.Write("#" & vbCrLf)
                 G_WorkF.Write("#-- エリア番号:" & G_BoxLayTb(CA_DocuAreaNo, G_BoxLayTbCnt))
                 G_WorkF.Write(", Box S/N:" & CStr(G_BoxLayTbCnt))
-                tmp_mename = G_BoxLayTb(3, G_BoxLayTbCnt)
-                G_WorkF.Write(", Box名:" & tmp_mename)
-                tmp_speed = G_KomaLayTb(10, G_BoxLayTb(1, G_BoxLayTbCnt))
-                G_WorkF.Write(", コマ名:" & tmp_speed & vbCrLf)
+                tmp_boxname = G_BoxLayTb(CA_BoxName, G_BoxLayTbCnt)
+                G_WorkF.Write(", Box名:" & tmp_boxname)
+                tmp_komaname = G_KomaLayTb(CA_KmL_KomaName, G_BoxLayTb(CA_BoxKomaTNo, G_BoxLayTbCnt))
+                G_WorkF.Write(", コマ名:" & tmp_komaname & vbCrLf)
 
-                tmp_type = G_BoxLayTb(2, G_BoxLayTbCnt)
+                tmp_type = G_BoxLayTb(CA_FigType, G_BoxLayTbCnt)
                 ' Only three box types are accepted; any other ends the run and names the koma and
                 ' box.
                 If tmp_type = "テキスト" Then
@@ -924,11 +924,11 @@ Partial Module Module1
                 ElseIf tmp_type = "図形" Then
                     G_WorkF.Write("D")
                 Else
-                    F_msg_quit("コマ名「" & tmp_speed & "」内のBox名「" & tmp_mename & "」が不明です。" & vbCrLf & vbCrLf & "MXPの設定もしくはコマ定義ファイルを再確認ください。")
+                    F_msg_quit("コマ名「" & tmp_komaname & "」内のBox名「" & tmp_boxname & "」が不明です。" & vbCrLf & vbCrLf & "MXPの設定もしくはコマ定義ファイルを再確認ください。")
                 End If
 
                 G_WorkF.Write(vbTab)
-                Select Case G_BoxLayTb(4, G_BoxLayTbCnt)
+                Select Case G_BoxLayTb(CA_FigShape, G_BoxLayTbCnt)
                     Case 1 ' Rectangle
                         G_WorkF.Write("1")
                     Case 2 ' 円/楕円
@@ -936,7 +936,7 @@ Partial Module Module1
                     Case 3 ' 図形
                         G_WorkF.Write("3")
                     Case Else
-                        F_msg_quit("形状種エラー（" & G_BoxLayTb(4, G_BoxLayTbCnt) & "）。（矩形｜円/楕円｜図形）なし。コマ名=" & G_KomaLayTb(10, G_BoxLayTb(1, G_BoxLayTbCnt)) & " BOX名=" & G_BoxLayTb(3, G_BoxLayTbCnt) & " エラー終了")
+                        F_msg_quit("形状種エラー（" & G_BoxLayTb(CA_FigShape, G_BoxLayTbCnt) & "）。（矩形｜円/楕円｜図形）なし。コマ名=" & G_KomaLayTb(CA_KmL_KomaName, G_BoxLayTb(CA_BoxKomaTNo, G_BoxLayTbCnt)) & " BOX名=" & G_BoxLayTb(CA_BoxName, G_BoxLayTbCnt) & " エラー終了")
                 End Select
 
                 ' Field order must follow the "# T", "# I" and "# D" header lines above: common
@@ -1011,15 +1011,15 @@ Partial Module Module1
         MaxPage = 1
         For i = 1 To UBound(G_KomaLayTb, 2)
             G_KomaLayTbCnt = i
-            tmp_combo = G_KomaLayTb(3, G_KomaLayTbCnt)
-            If MaxPage < tmp_combo Then
-                MaxPage = tmp_combo
+            tmp_pageno = G_KomaLayTb(CA_KmL_PageNo, G_KomaLayTbCnt)
+            If MaxPage < tmp_pageno Then
+                MaxPage = tmp_pageno
             End If
         Next
 
         ' The master name (column 0) of the page at Pre_Section + ShizenKaiPage is passed to
         ' F_SetSectionPages.
-        LayoutPageNum = G_PageInfoTbl(0, Pre_Section + ShizenKaiPage)
+        LayoutPageNum = G_PageInfoTbl(CA_MstName, Pre_Section + ShizenKaiPage)
 
         ' The output path is written once before section pages are set up, and the document is
         ' then reopened from that file. F_SetSectionPages runs only after the reopen.
@@ -1039,24 +1039,24 @@ Partial Module Module1
         G_BoxDelFlag = True : OldPageNum = -1
         lastDanNo = -1 : G_IniPageNo = 0 : G_IniBoxNo = -1 : G_IniKomaNo = -1
         For G_saved_PageNo = 1 To MaxPage
-            Me_IsHead = True
+            IsPageHead = True
 
             For G_KomaLayTblCnt = 1 To UBound(G_KomaLayTb, 2)
                 G_KomaLayTbCnt = G_KomaLayTblCnt
                 ' Column 3 is converted with CInt and pages start at 1, so a koma whose page is
                 ' still 0 or empty is never written.
-                If G_saved_PageNo = CInt(G_KomaLayTb(3, G_KomaLayTbCnt)) Then
+                If G_saved_PageNo = CInt(G_KomaLayTb(CA_KmL_PageNo, G_KomaLayTbCnt)) Then
 
-                    G_PageInfoTblNo = G_KomaLayTb(15, G_KomaLayTbCnt)
+                    G_PageInfoTblNo = G_KomaLayTb(CA_KmL_PgTNo, G_KomaLayTbCnt)
                     For G_BoxLayTblCnt = 1 To UBound(G_BoxLayTb, 2)
                         G_BoxLayTbCnt = G_BoxLayTblCnt
                         ' The output flag may hold the string "True" or a Boolean True; both
                         ' count.
-                        If G_KomaLayTbCnt = CInt(G_BoxLayTb(1, G_BoxLayTbCnt)) And _
+                        If G_KomaLayTbCnt = CInt(G_BoxLayTb(CA_BoxKomaTNo, G_BoxLayTbCnt)) And _
                             (G_BoxLayTb(CA_BoxOutputFlag, G_BoxLayTbCnt) = "True" Or G_BoxLayTb(CA_BoxOutputFlag, G_BoxLayTbCnt)) Then
                             ' The page header is written once per page, on its first output box,
                             ' so a layout page with no output box gets no page line in this loop.
-                            If Me_IsHead = True Then
+                            If IsPageHead = True Then
 
                                 targetPage = Pre_Section + G_saved_PageNo                                                                                      '-- PageNoの絶対アドレス
                                 OtherSecPageNo = targetPage
@@ -1064,8 +1064,8 @@ Partial Module Module1
                                 ' G_PageInfoTbl and belongs to the target section. Otherwise the
                                 ' previous page's master name is reused.
                                 If OtherSecPageNo <= UBound(G_PageInfoTbl, 2) Then
-                                    If G_PageInfoTbl(1, OtherSecPageNo) = G_b2_section Then                                                                         '-- 今回登録された頁情報がある場合
-                                        G_b2_master = G_PageInfoTbl(0, OtherSecPageNo)                                                               '-- 今回登録された頁情報でマスター名取得
+                                    If G_PageInfoTbl(CA_SecName, OtherSecPageNo) = G_b2_section Then                                                                         '-- 今回登録された頁情報がある場合
+                                        G_b2_master = G_PageInfoTbl(CA_MstName, OtherSecPageNo)                                                               '-- 今回登録された頁情報でマスター名取得
                                     End If
                                 End If
                                 G_WorkF.Write("# === Page Nombre " & targetPage & " ===" & vbCrLf)
@@ -1073,7 +1073,7 @@ Partial Module Module1
                                 G_WorkF.Write("""" & G_b2_master & """" & vbTab)
                                 G_WorkF.Write("""" & G_b2_section & """" & vbCrLf)
                                 G_WorkF.WriteLine("#エリア" & vbTab & "番号" & vbTab & "左上Ｘ" & vbTab & "左上Ｙ" & vbTab & "前頁" & vbTab & "前エリア番号" & vbTab & "次頁" & vbTab & "次エリア番号" & vbTab & "本文の背面指定" & vbTab & "インポートファイル名")
-                                Me_IsHead = False
+                                IsPageHead = False
                                 tmpOldFigX = lastTopleftFigXPlus
                                 lastTopleftFigXPlus = G_BoxLayTb(CA_DocuAreaNo, G_BoxLayTbCnt)         '-- 今回の左上配置図形ボックス番号登録
                             End If
@@ -1088,12 +1088,12 @@ Partial Module Module1
                             End If
 
                             ' 回り込み処理
-                            RecordX = G_KomaLayTb(4, G_KomaLayTbCnt)                                                                           '-- Ｘ座標値出力
-                            RecordY = G_KomaLayTb(5, G_KomaLayTbCnt)                                                                           '-- Ｙ座標値出力
+                            RecordX = G_KomaLayTb(CA_KmL_X, G_KomaLayTbCnt)                                                                           '-- Ｘ座標値出力
+                            RecordY = G_KomaLayTb(CA_KmL_Y, G_KomaLayTbCnt)                                                                           '-- Ｙ座標値出力
 
                             '-- 回り込み処理 2017/06/07--
                             '-- 横方向への回り込み処理
-                            Yoko_Komi = G_KomaLayTb(2, G_KomaLayTbCnt)
+                            Yoko_Komi = G_KomaLayTb(CA_KmL_LayoutDir, G_KomaLayTbCnt)
 
                             Select Case Yoko_Komi
                                 Case "逆横", "右上から横組", "縦", "右上から縦組", "右下から横組", "右下から縦組"
@@ -1101,14 +1101,14 @@ Partial Module Module1
                                     ' page area width (G_PageInfo column 5): X' = width - (X +
                                     ' koma width). Example: width 1000, X 100 and koma width 200
                                     ' give 700.
-                                    RecordX = G_PageInfo(5, G_PageInfoTblNo) - (RecordX + G_KomaLayTb(6, G_KomaLayTbCnt))
+                                    RecordX = G_PageInfo(CA_PgHanW, G_PageInfoTblNo) - (RecordX + G_KomaLayTb(CA_KmL_W, G_KomaLayTbCnt))
                                 Case Else
                             End Select
                             Select Case Yoko_Komi
                                 Case "左下から横組", "左下から縦組", "右下から横組", "右下から縦組"
                                     ' Directions that start from the bottom mirror Y the same way
                                     ' inside the page area height (column 6).
-                                    RecordY = G_PageInfo(6, G_PageInfoTblNo) - (RecordY + G_KomaLayTb(7, G_KomaLayTbCnt))
+                                    RecordY = G_PageInfo(CA_PgHanH, G_PageInfoTblNo) - (RecordY + G_KomaLayTb(CA_KmL_H, G_KomaLayTbCnt))
                                 Case Else
                             End Select
 
@@ -1129,28 +1129,28 @@ Partial Module Module1
                             ' Int rounds down, so fractions are dropped and negative values move
                             ' one unit lower.
                             G_WorkF.Write(Int(RecordY + G_PageY) & vbTab)
-                            If G_BoxLayTb(2, G_BoxLayTbCnt) = "テキスト" Then
-                                fg_mumoku = G_BoxLayTb(CA_BoxMumNo, G_BoxLayTbCnt)
+                            If G_BoxLayTb(CA_FigType, G_BoxLayTbCnt) = "テキスト" Then
+                                MumBoxNo = G_BoxLayTb(CA_BoxMumNo, G_BoxLayTbCnt)
 
-                                If fg_mumoku >= 0 Then
+                                If MumBoxNo >= 0 Then
 
                                     ' Previous-link fields are the linked box's page minus this
                                     ' page, then the linked box's per-page area number. Example: a
                                     ' linked box on page 5 seen from page 3 writes 2. A negative
                                     ' index means no link and writes -1 and -1.
-                                    KomaLayTblCnt = G_KomaLayTb(3, G_BoxLayTb(1, fg_mumoku))
+                                    KomaLayTblCnt = G_KomaLayTb(CA_KmL_PageNo, G_BoxLayTb(CA_BoxKomaTNo, MumBoxNo))
                                     G_WorkF.Write(KomaLayTblCnt - G_saved_PageNo & vbTab)
-                                    G_WorkF.Write(G_BoxLayTb(CA_PageAreaNo, fg_mumoku) & vbTab)
+                                    G_WorkF.Write(G_BoxLayTb(CA_PageAreaNo, MumBoxNo) & vbTab)
                                 Else
                                     G_WorkF.Write("-1" & vbTab & "-1" & vbTab)
                                 End If
 
                                 ' "f" fills the back-placement column for every text area.
-                                fg_kidoku = G_BoxLayTb(CA_BoxKidNo, G_BoxLayTbCnt)
-                                If fg_kidoku >= 0 Then
-                                    KomaLayTblCnt = G_KomaLayTb(3, G_BoxLayTb(1, fg_kidoku))
+                                KidBoxNo = G_BoxLayTb(CA_BoxKidNo, G_BoxLayTbCnt)
+                                If KidBoxNo >= 0 Then
+                                    KomaLayTblCnt = G_KomaLayTb(CA_KmL_PageNo, G_BoxLayTb(CA_BoxKomaTNo, KidBoxNo))
                                     G_WorkF.Write(KomaLayTblCnt - G_saved_PageNo & vbTab)
-                                    G_WorkF.Write(G_BoxLayTb(CA_PageAreaNo, fg_kidoku) & vbTab)
+                                    G_WorkF.Write(G_BoxLayTb(CA_PageAreaNo, KidBoxNo) & vbTab)
                                     G_WorkF.Write("f" & vbTab)
                                 Else
                                     G_WorkF.Write("-1" & vbTab & "-1" & vbTab & "f" & vbTab)
@@ -1160,14 +1160,14 @@ Partial Module Module1
                                 ' gets a chained text file when a next link exists, or a
                                 ' single-box text file when neither link exists. Boxes further
                                 ' along a chain leave this column empty.
-                                If fg_mumoku <= 0 And fg_kidoku > 0 Then
+                                If MumBoxNo <= 0 And KidBoxNo > 0 Then
                                     G_WorkF.Write(F_MakeChainedTextFile(G_BoxLayTbCnt))
                                 End If
-                                If fg_mumoku <= 0 And fg_kidoku <= 0 Then
+                                If MumBoxNo <= 0 And KidBoxNo <= 0 Then
                                     G_WorkF.Write(F_WriteTmpTextFile(G_BoxLayTbCnt))
                                 End If
 
-                            ElseIf G_BoxLayTb(2, G_BoxLayTbCnt) = "画像" Then
+                            ElseIf G_BoxLayTb(CA_FigType, G_BoxLayTbCnt) = "画像" Then
                                 ' Image and figure areas carry no links: four -1 fields and "f".
                                 ' Images then add their quoted file path as the import name.
                                 G_WorkF.Write("-1" & vbTab & "-1" & vbTab & "-1" & vbTab & "-1" & vbTab & "f" & vbTab)
@@ -1190,9 +1190,9 @@ Partial Module Module1
         ' 8. Only pages still belonging to G_b2_section get a page line, and the first page of
         ' another section ends the run.
         For targetPage = (Pre_Section + G_saved_PageNo) To UBound(G_PageInfoTbl, 2)
-            If G_PageInfoTbl(1, targetPage) <> G_b2_section Then Exit For    '-- b2_section＝コマ割の区間
+            If G_PageInfoTbl(CA_SecName, targetPage) <> G_b2_section Then Exit For    '-- b2_section＝コマ割の区間
 
-            G_b2_master = G_PageInfoTbl(0, targetPage)                       '-- 今回登録された頁情報でマスター名取得
+            G_b2_master = G_PageInfoTbl(CA_MstName, targetPage)                       '-- 今回登録された頁情報でマスター名取得
             ' 頁開始指定
 
             G_WorkF.Write("# === Page Nombre " & targetPage & " ===" & vbCrLf)
@@ -1222,7 +1222,7 @@ Partial Module Module1
         Err.Clear()
         ' Opened as Unicode. Err is checked once after all writes, so a failed open or write
         ' anywhere in this block ends the run there.
-        G_WorkVbsF = G_fso.OpenTextFile(G_DebugVbsF, 2, True, True)   '-- 2:書込、オーバーライト=True、念の為オープンリトライ付き
+        G_WorkVbsF = G_fso.OpenTextFile(G_DebugVbsF, ForWriting, True, True)   '-- 書込、オーバーライト=True、念の為オープンリトライ付き
         G_WorkVbsF.Write("Option Explicit" & vbCrLf)
         G_WorkVbsF.Write("Dim app" & vbCrLf)
         G_WorkVbsF.Write("Dim doc" & vbCrLf)

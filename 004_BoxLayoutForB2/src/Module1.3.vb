@@ -140,9 +140,8 @@ Partial Module Module1
 
         ' An empty path turns logging off.
         If G_log_file <> "" Then
-            ' Mode 8 appends and True creates a missing file. Format -1 writes Unicode, so every
-            ' line of the log has the same encoding.
-            objLogFile = G_fso.OpenTextFile(G_log_file, 8, True, -1)
+            ' True creates a missing file. Every line of the log is Unicode.
+            objLogFile = G_fso.OpenTextFile(G_log_file, ForAppending, True, C_Unicode)
             log_message = Now & " " & "(KomaLayOut)-> " & message
 
             objLogFile.WriteLine(log_message)
@@ -160,8 +159,8 @@ Partial Module Module1
         Dim objRetvalFile
 
         If G_return_value_file <> "" Then
-            ' Mode 2 overwrites, so the file keeps only the last return value.
-            objRetvalFile = G_fso.OpenTextFile(G_return_value_file, 2, True, -1)
+            ' Writing overwrites, so the file keeps only the last return value.
+            objRetvalFile = G_fso.OpenTextFile(G_return_value_file, ForWriting, True, C_Unicode)
 
             objRetvalFile.WriteLine(return_value)
             objRetvalFile.Close
@@ -192,7 +191,7 @@ Partial Module Module1
         W_Gyo = A_PageInfoTblNo + 1
         ' ReDim Preserve can only resize the last dimension, so rows sit in the second index and
         ' columns in the first. Passing 4 grows the table to rows 0..5 and returns 5.
-        ReDim Preserve G_PageInfo(11, W_Gyo)
+        ReDim Preserve G_PageInfo(CA_PgTSize, W_Gyo)
 
         Call F_QuitIfError("F_ReDimPageInfo")
         F_ReDimPageInfo = W_Gyo
@@ -203,9 +202,9 @@ Partial Module Module1
         Err.Clear()
         Dim W_Gyo
         W_Gyo = A_KomaInfoTblNo + 1
-        ReDim Preserve G_KomaInfo(3, W_Gyo)
+        ReDim Preserve G_KomaInfo(CA_KomTSize, W_Gyo)
         ' Column 0 holds the parent page row, which links each frame to its page.
-        G_KomaInfo(0, W_Gyo) = A_PageInfoTblNo
+        G_KomaInfo(CA_PgStyleNo, W_Gyo) = A_PageInfoTblNo
 
         Call F_QuitIfError("F_ReDimKomaInfo")
         F_ReDimKomaInfo = W_Gyo
@@ -217,22 +216,22 @@ Partial Module Module1
         Dim W_Gyo
         W_Gyo = A_BoxInfoTblNo + 1
         ' Column indexes run from 0 to 66, and the CA_Box constants use 17 to 53 of them.
-        ReDim Preserve G_BoxInfo(66, W_Gyo)
+        ReDim Preserve G_BoxInfo(CA_BoxTSize, W_Gyo)
         ' Columns 0 and 1 link the box to its page row and frame row.
-        G_BoxInfo(0, W_Gyo) = A_PageInfoTblNo
-        G_BoxInfo(1, W_Gyo) = A_KomaInfoTblNo
-        G_BoxInfo(4, W_Gyo) = 1
-        G_BoxInfo(5, W_Gyo) = 0
-        G_BoxInfo(6, W_Gyo) = 0
+        G_BoxInfo(CA_BoxPgTNo, W_Gyo) = A_PageInfoTblNo
+        G_BoxInfo(CA_BoxKomaTNo, W_Gyo) = A_KomaInfoTblNo
+        G_BoxInfo(CA_FigShape, W_Gyo) = 1
+        G_BoxInfo(CA_BoxOffX, W_Gyo) = 0
+        G_BoxInfo(CA_BoxOffY, W_Gyo) = 0
 
-        G_BoxInfo(9, W_Gyo) = "実線"
-        G_BoxInfo(10, W_Gyo) = "ブラック"
-        G_BoxInfo(11, W_Gyo) = 1000
-        G_BoxInfo(12, W_Gyo) = 0
-        G_BoxInfo(13, W_Gyo) = ""
-        G_BoxInfo(14, W_Gyo) = 1000
-        G_BoxInfo(15, W_Gyo) = 0
-        G_BoxInfo(16, W_Gyo) = 0
+        G_BoxInfo(CA_BoxLineID, W_Gyo) = "実線"
+        G_BoxInfo(CA_BoxLineColorID, W_Gyo) = "ブラック"
+        G_BoxInfo(CA_BoxLineColorShade, W_Gyo) = 1000
+        G_BoxInfo(CA_BoxLineThick, W_Gyo) = 0
+        G_BoxInfo(CA_BoxPaintColor, W_Gyo) = ""
+        G_BoxInfo(CA_BoxPaintColorShade, W_Gyo) = 1000
+        G_BoxInfo(CA_BoxAroundType, W_Gyo) = 0
+        G_BoxInfo(CA_BoxTurnType, W_Gyo) = 0
 
         G_BoxInfo(CA_BoxAkiOutTop, W_Gyo) = 0
         G_BoxInfo(CA_BoxAkiOutBottom, W_Gyo) = 0
@@ -293,52 +292,52 @@ Partial Module Module1
         Err.Clear()
         Select Case A_ParaKey
             Case "頁体裁名"
-                G_PageInfo(0, A_PageInfoTblNo) = A_ParaData
+                G_PageInfo(CA_PgStyleName, A_PageInfoTblNo) = A_ParaData
 
             Case "全頁開始位置横"
                 ' The all-pages key sets both the odd (1) and even (2) columns. An odd or even key
                 ' that comes later overrides just one side, so key order matters.
-                G_PageInfo(1, A_PageInfoTblNo) = F_ConvL(A_ParaData)
-                G_PageInfo(2, A_PageInfoTblNo) = F_ConvL(A_ParaData)
+                G_PageInfo(CA_PgHanX1, A_PageInfoTblNo) = F_ConvL(A_ParaData)
+                G_PageInfo(CA_PgHanX2, A_PageInfoTblNo) = F_ConvL(A_ParaData)
 
             Case "奇頁開始位置横"
-                G_PageInfo(1, A_PageInfoTblNo) = F_ConvL(A_ParaData)
+                G_PageInfo(CA_PgHanX1, A_PageInfoTblNo) = F_ConvL(A_ParaData)
 
             Case "偶頁開始位置横"
-                G_PageInfo(2, A_PageInfoTblNo) = F_ConvL(A_ParaData)
+                G_PageInfo(CA_PgHanX2, A_PageInfoTblNo) = F_ConvL(A_ParaData)
 
             Case "全頁開始位置縦"
                 ' The same rule applies here: column 3 is odd pages and column 4 is even pages.
-                G_PageInfo(3, A_PageInfoTblNo) = F_ConvL(A_ParaData)
-                G_PageInfo(4, A_PageInfoTblNo) = F_ConvL(A_ParaData)
+                G_PageInfo(CA_PgHanY1, A_PageInfoTblNo) = F_ConvL(A_ParaData)
+                G_PageInfo(CA_PgHanY2, A_PageInfoTblNo) = F_ConvL(A_ParaData)
 
             Case "奇頁開始位置縦"
-                G_PageInfo(3, A_PageInfoTblNo) = F_ConvL(A_ParaData)
+                G_PageInfo(CA_PgHanY1, A_PageInfoTblNo) = F_ConvL(A_ParaData)
 
             Case "偶頁開始位置縦"
-                G_PageInfo(4, A_PageInfoTblNo) = F_ConvL(A_ParaData)
+                G_PageInfo(CA_PgHanY2, A_PageInfoTblNo) = F_ConvL(A_ParaData)
 
             Case "版面サイズ横"
-                G_PageInfo(5, A_PageInfoTblNo) = F_ConvL(A_ParaData)
+                G_PageInfo(CA_PgHanW, A_PageInfoTblNo) = F_ConvL(A_ParaData)
 
             Case "版面サイズ縦"
-                G_PageInfo(6, A_PageInfoTblNo) = F_ConvL(A_ParaData)
+                G_PageInfo(CA_PgHanH, A_PageInfoTblNo) = F_ConvL(A_ParaData)
 
             Case "格子サイズ横"
-                G_PageInfo(7, A_PageInfoTblNo) = F_ConvL(A_ParaData)
+                G_PageInfo(CA_PgGridW, A_PageInfoTblNo) = F_ConvL(A_ParaData)
 
             Case "格子サイズ縦"
-                G_PageInfo(8, A_PageInfoTblNo) = F_ConvL(A_ParaData)
+                G_PageInfo(CA_PgGridH, A_PageInfoTblNo) = F_ConvL(A_ParaData)
 
             Case "格子数横"
                 ' Counts and the stacking direction are stored as given, without F_ConvL.
-                G_PageInfo(9, A_PageInfoTblNo) = A_ParaData
+                G_PageInfo(CA_PgGridM, A_PageInfoTblNo) = A_ParaData
 
             Case "格子数縦"
-                G_PageInfo(10, A_PageInfoTblNo) = A_ParaData
+                G_PageInfo(CA_PgGridN, A_PageInfoTblNo) = A_ParaData
 
             Case "積木方向"
-                G_PageInfo(11, A_PageInfoTblNo) = A_ParaData
+                G_PageInfo(CA_PgLayDir, A_PageInfoTblNo) = A_ParaData
 
         End Select
 
@@ -355,14 +354,14 @@ Partial Module Module1
         Err.Clear()
         Select Case A_ParaKey
             Case "コマ名"
-                G_KomaInfo(1, A_KomaInfoTblNo) = A_ParaData
+                G_KomaInfo(CA_KomName, A_KomaInfoTblNo) = A_ParaData
 
             ' Both spellings of the key fill the same column.
             Case "コマサイズ横", "コマ幅"
-                G_KomaInfo(2, A_KomaInfoTblNo) = F_ConvL(A_ParaData)
+                G_KomaInfo(CA_KomW, A_KomaInfoTblNo) = F_ConvL(A_ParaData)
 
             Case "コマサイズ縦", "コマ高"
-                G_KomaInfo(3, A_KomaInfoTblNo) = F_ConvL(A_ParaData)
+                G_KomaInfo(CA_KomH, A_KomaInfoTblNo) = F_ConvL(A_ParaData)
 
         End Select
 

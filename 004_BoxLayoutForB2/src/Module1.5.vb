@@ -34,7 +34,7 @@ Partial Module Module1
 
         ' The file is opened for reading in Unicode and is created if missing. Only the first line
         ' is read, so an empty file returns "".
-        With G_fso.OpenTextFile(A_TagTextFile, 1, True, -1)
+        With G_fso.OpenTextFile(A_TagTextFile, ForReading, True, C_Unicode)
             Do Until .AtEndOfStream
                 TagText = .ReadLine()
                 Exit Do

@@ -156,9 +156,9 @@ Partial Module Module1
         ' match, the G_BoxLayTb column keeps its old values.
         For L_Row = 1 To UBound(G_BoxInfo, 2)
             '各コマの最上位レイヤーのテキスト枠
-            If G_BoxInfo(3, L_Row) = A_BoxName Then
+            If G_BoxInfo(CA_BoxName, L_Row) = A_BoxName Then
                 '同じコマ
-                If G_BoxInfo(1, L_Row) = A_KomaNo Then
+                If G_BoxInfo(CA_BoxKomaTNo, L_Row) = A_KomaNo Then
                     ' Every column of the matching row is copied, so G_BoxLayTb must have at least
                     ' as many rows as G_BoxInfo has columns.
                     For L_Col = 0 To UBound(G_BoxInfo, 1)
@@ -187,9 +187,9 @@ Partial Module Module1
         '直前コマ以降で仮決定コマのページをアップ
         For L_i = A_KomaLayTbCnt To UBound(G_KomaLayTb, 2)
             '仮決定コマで数字開始ページ
-            If G_KomaLayTb(16, L_i) <> "$位置確定済み$" And IsNumeric(G_KomaLayTb(3, L_i)) Then
+            If G_KomaLayTb(CA_KmL_Status, L_i) <> "$位置確定済み$" And IsNumeric(G_KomaLayTb(CA_KmL_PageNo, L_i)) Then
                 '数字開始ページナンバーをアップ
-                G_KomaLayTb(3, L_i) = (G_KomaLayTb(3, L_i) + A_AddPage)
+                G_KomaLayTb(CA_KmL_PageNo, L_i) = (G_KomaLayTb(CA_KmL_PageNo, L_i) + A_AddPage)
                 L_Num = L_Num + 1
             End If
         Next
@@ -253,12 +253,12 @@ Partial Module Module1
         Dim L_Page
         Dim L_y As Integer
 
-        L_Page = G_KomaLayTb(3, A_KmL_i)
+        L_Page = G_KomaLayTb(CA_KmL_PageNo, A_KmL_i)
 
         F_EmptyPage = True
 
         For L_y = 0 To UBound(G_KomaLayTb, 2)
-            If G_KomaLayTb(3, L_y) = L_Page And G_KomaLayTb(16, L_y) = "$位置確定済み$" And G_KomaLayTb(14, L_y) <> "許可" Then
+            If G_KomaLayTb(CA_KmL_PageNo, L_y) = L_Page And G_KomaLayTb(CA_KmL_Status, L_y) = "$位置確定済み$" And G_KomaLayTb(CA_KmL_UpLayout, L_y) <> "許可" Then
                 F_EmptyPage = False
                 Exit Function
             End If
@@ -333,7 +333,7 @@ Partial Module Module1
         Dim L_Space As New ArrayList(L_All_X)
 
         L_CurXn = 0
-        L_Page = G_KomaLayTb(15, A_KomaLayTbCnt)
+        L_Page = G_KomaLayTb(CA_KmL_PgTNo, A_KomaLayTbCnt)
 
         SetTmpArrayNo4TateGumi(A_KomaLayTbCnt)
 
@@ -348,12 +348,12 @@ Partial Module Module1
         L_CellCntXn = Fix(L_PgWn / L_GridWn + 0.5)
         L_CellCntYn = Fix(L_PgHn / L_GridHn + 0.5)
         L_CellCnt = L_CellCntXn * L_CellCntYn
-        L_pn = G_KomaLayTb(3, A_KomaLayTbCnt)
+        L_pn = G_KomaLayTb(CA_KmL_PageNo, A_KomaLayTbCnt)
         L_kwn = G_KomaLayTb(G_KmL_W, A_KomaLayTbCnt)
         L_khn = G_KomaLayTb(G_KmL_H, A_KomaLayTbCnt)
         '-----------------------------------------------------------------
         'マス目からの距離によりコマのX座標を求める
-        L_GrNo = G_KomaLayTb(11, A_KomaLayTbCnt)
+        L_GrNo = G_KomaLayTb(CA_Kml_Align, A_KomaLayTbCnt)
         ' 11       内部構造		        difault    様(デフォルト) or 格子, 段組, 袋           
         If L_GrNo = "格子" Then
             '格子マス目

@@ -27,7 +27,7 @@ Partial Module Module1
 		If L_Result = "OK" Then
 			' X座標がL_X<= X座標<=L_Xeの範囲にある、また、以下の範囲に有るコマの有無を探す
 			For Ztb_Cnt As Integer = 0 To UBound(G_KomaLayTb, 2)
-				If G_KomaLayTb(3, Ztb_Cnt) = L_PageNo  And  G_KomaLayTb(16, Ztb_Cnt) = "$位置確定済み$"  And  G_KomaLayTb(14, Ztb_Cnt) <> "許可" Then
+				If G_KomaLayTb(CA_KmL_PageNo, Ztb_Cnt) = L_PageNo  And  G_KomaLayTb(CA_KmL_Status, Ztb_Cnt) = "$位置確定済み$"  And  G_KomaLayTb(CA_KmL_UpLayout, Ztb_Cnt) <> "許可" Then
 					L_TmpX = G_KomaLayTb(G_KmL_X, Ztb_Cnt)
 					L_TmpY = G_KomaLayTb(G_KmL_Y, Ztb_Cnt)
 					L_TmpXE = L_TmpX + G_KomaLayTb(G_KmL_W, Ztb_Cnt)
@@ -59,7 +59,7 @@ Partial Module Module1
 		End If
 		If L_Result = "OK" Then
 			For Ztb_Cnt As Integer = 0 To UBound(G_KomaLayTb, 2)
-				If G_KomaLayTb(3, Ztb_Cnt) = L_PageNo  And  G_KomaLayTb(16, Ztb_Cnt) = "$位置確定済み$"  And  G_KomaLayTb(14, Ztb_Cnt) <> "許可" Then
+				If G_KomaLayTb(CA_KmL_PageNo, Ztb_Cnt) = L_PageNo  And  G_KomaLayTb(CA_KmL_Status, Ztb_Cnt) = "$位置確定済み$"  And  G_KomaLayTb(CA_KmL_UpLayout, Ztb_Cnt) <> "許可" Then
 					L_TmpX = G_KomaLayTb(G_KmL_X, Ztb_Cnt)
 					L_TmpY = G_KomaLayTb(G_KmL_Y, Ztb_Cnt)
 					L_TmpXE = L_TmpX + G_KomaLayTb(G_KmL_W, Ztb_Cnt)
@@ -129,7 +129,7 @@ ExitFunction:
 			If IsNumeric(L_YE) = False Or IsNothing(L_YE) Then L_YE = -1
 			' Items with width zero or less count as unplaced. Fixed and provisional items both
 			' count here.
-			If G_KomaLayTb(3, L_ZCnt) = A_PageNo  And  G_KomaLayTb(G_KmL_W, L_ZCnt) > 0  And  G_KomaLayTb(14, L_ZCnt) <> "許可" Then
+			If G_KomaLayTb(CA_KmL_PageNo, L_ZCnt) = A_PageNo  And  G_KomaLayTb(G_KmL_W, L_ZCnt) > 0  And  G_KomaLayTb(CA_KmL_UpLayout, L_ZCnt) <> "許可" Then
 				If (                                                     _
 				L_YS = A_YS  Or  A_YE = L_YE  Or                         _
 				(L_YS < A_YS  And  A_YS < L_YE)  Or                      _
@@ -174,7 +174,7 @@ ExitFunction:
 		' Column 2 names the composition direction. Vertical layouts swap the X/Y and W/H column
 		' numbers, so this must run before any function reads G_KmL_*, G_PgGrid* or G_Box* for
 		' that item. Vertical X comes from column 5, horizontal X from column 4.
-		Select Case G_KomaLayTb(2, A_KomaLayTbCnt)		'「縦組中」～「左下から縦組」
+		Select Case G_KomaLayTb(CA_KmL_LayoutDir, A_KomaLayTbCnt)		'「縦組中」～「左下から縦組」
 		Case "縦",  "左縦",  "右上から縦組",  "左上から縦組",  "右下から縦組",  "左下から縦組"
 			G_PgHanH = 5
 			G_PgHanW = 6
@@ -244,7 +244,7 @@ ExitFunction:
 
 		' 関数の戻り値（調整に寄与したコマの数をセット）
 		For Ztb_Cnt = 0 To UBound(G_KomaLayTb, 2)
-			If G_KomaLayTb(16, Ztb_Cnt) = "$均等用暫定位置$"  And  G_KomaLayTb(G_KmL_Y, Ztb_Cnt) = A_Y Then
+			If G_KomaLayTb(CA_KmL_Status, Ztb_Cnt) = "$均等用暫定位置$"  And  G_KomaLayTb(G_KmL_Y, Ztb_Cnt) = A_Y Then
 				L_Result = L_Result + 1
 
 				L_KingWidth = CLng(G_KomaLayTb(G_KmL_VW, Ztb_Cnt))
@@ -292,7 +292,7 @@ ExitFunction:
 		' 非均等で枠の幅が一定でない物があるときには、コマとコマの間隔を詰める必要有り
 		L_XPos = 0
 		For Ztb_Cnt = 0 To UBound(G_KomaLayTb, 2)
-			If G_KomaLayTb(16, Ztb_Cnt) = "$均等用暫定位置$"  And  G_KomaLayTb(G_KmL_Y, Ztb_Cnt) = A_Y Then
+			If G_KomaLayTb(CA_KmL_Status, Ztb_Cnt) = "$均等用暫定位置$"  And  G_KomaLayTb(G_KmL_Y, Ztb_Cnt) = A_Y Then
 				' Each item moves right by the width and gap added to the items before it in table
 				' order, so the first keeps its X and a row's items must sit in the table left to
 				' right. With a remainder of 30, four items and no VW, L_Keisuu is 10, the shifts
@@ -333,10 +333,10 @@ ExitFunction:
 		L_Result = 0
 		For Ztb_Cnt As Integer = 0 To UBound(G_KomaLayTb, 2)
 			' 一箇所でも確定した場合、＋１する
-			If G_KomaLayTb(16, Ztb_Cnt) = "$均等用暫定位置$" Then
+			If G_KomaLayTb(CA_KmL_Status, Ztb_Cnt) = "$均等用暫定位置$" Then
 				' Every provisional item on every row is promoted, and F_FindSpaceLowerRight then
 				' treats it as an obstacle.
-				G_KomaLayTb(16, Ztb_Cnt) = "$位置確定済み$"
+				G_KomaLayTb(CA_KmL_Status, Ztb_Cnt) = "$位置確定済み$"
 				L_Result = L_Result + 1
 			End If
 		Next

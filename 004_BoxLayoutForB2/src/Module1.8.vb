@@ -111,7 +111,7 @@ Partial Module Module1
         G_FileNo = G_FileNo + 1
 
         'ファイルオープン
-        FileNames = G_fso.OpenTextFile(WrkFile, 2, True, -1)  '1 for read, 2 for write., CreateIfNotExists, UNICODE=-1, ASCII=0
+        FileNames = G_fso.OpenTextFile(WrkFile, ForWriting, True, C_Unicode)  'CreateIfNotExists
 
         'TXLBOX配列参照
         wrkStr = Split(G_BoxLayTb(CA_BoxText, A_BoxLayTbCnt), "￥ｎ")
@@ -161,7 +161,7 @@ Partial Module Module1
         Next
 
         'ファイルオープン
-        wFp = G_fso.OpenTextFile(WrkFile, 2, True, -1)  '1 for read, 2 for write., CreateIfNotExists. UNICODE=-1, ASCII=0
+        wFp = G_fso.OpenTextFile(WrkFile, ForWriting, True, C_Unicode)  'CreateIfNotExists
 
         ' Unlike F_WriteTmpTextFile, lines starting with the LBox marker are kept here.
         wFp.Write(Replace(G_BoxLayTb(CA_BoxText, A_BoxLayTbCnt), "￥ｎ", vbCrLf))

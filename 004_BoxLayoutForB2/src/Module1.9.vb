@@ -93,8 +93,8 @@ Partial Module Module1
                 ' Box width and height are read from the current row of G_BoxLayTb for each
                 ' parameter. They are the upper bounds for the inner margins and the column gap
                 ' below.
-                w_Height = G_BoxLayTb(8, G_BoxLayTbCnt)
-                w_Width = G_BoxLayTb(7, G_BoxLayTbCnt)
+                w_Height = G_BoxLayTb(CA_BoxHeight, G_BoxLayTbCnt)
+                w_Width = G_BoxLayTb(CA_BoxWidth, G_BoxLayTbCnt)
 
                 ' Names must match exactly and case-sensitively, and full-width letters such as Ｗ
                 ' must match the case labels as written. Unknown names are ignored without a
@@ -196,12 +196,12 @@ Partial Module Module1
                         If IsNumeric(w_EvResult) And Not IsNothing(w_EvResult) Then
                             ' Int floors instead of rounding: 3.9 gives 3 and -0.5 gives -1. A
                             ' non-numeric value leaves the old count.
-                            G_PageInfo(9, G_PageInfoTblNo) = Int(w_EvResult)
+                            G_PageInfo(CA_PgGridM, G_PageInfoTblNo) = Int(w_EvResult)
                         End If
                     Case "格子数縦"                 '--- g_kei=10
                         '--- 1.2.0.0 ひとまず整数化だけする
                         If IsNumeric(w_EvResult) And Not IsNothing(w_EvResult) Then
-                            G_PageInfo(10, G_PageInfoTblNo) = Int(w_EvResult)
+                            G_PageInfo(CA_PgGridN, G_PageInfoTblNo) = Int(w_EvResult)
                         End If
                         '--------------------------------------------------------------------------------
                         '--- 改行改頁のためのパラメータ。
@@ -212,34 +212,34 @@ Partial Module Module1
                         ' G_KomaLayLine slots used here: 0 master, 1 section, 2 direction, 3 page,
                         ' 4 position, 5 position marker, 6 and 7 size, 8 and 9 range length, 10
                         ' name, 11 alignment, 12 line breaks, 13 page mode, 14 overlap.
-                        G_KomaLayLine(0) = w_Value
+                        G_KomaLayLine(CA_KmL_MasterName) = w_Value
                         '------------------------------
                         '--- セクション名
                     Case "セクション名"
-                        G_KomaLayLine(1) = w_Value
+                        G_KomaLayLine(CA_KmL_SectionName) = w_Value
                         '------------------------------
                         '--- 積木方向
                     Case "積木方向"
-                        G_KomaLayLine(2) = w_Value
+                        G_KomaLayLine(CA_KmL_LayoutDir) = w_Value
                         ' An evaluated 0 to 7 replaces the raw text stored just above with a
                         ' direction label. Any other value keeps the raw text.
                         Select Case w_EvResult
                             Case "0"
-                                G_KomaLayLine(2) = "左上から横組"   '#1   ''文字：文字送り－右方向、行送り－下方向
+                                G_KomaLayLine(CA_KmL_LayoutDir) = "左上から横組"   '#1   ''文字：文字送り－右方向、行送り－下方向
                             Case "1"
-                                G_KomaLayLine(2) = "左上から縦組"   '#2   ''文字：文字送り－下方向、行送り－左方向
+                                G_KomaLayLine(CA_KmL_LayoutDir) = "左上から縦組"   '#2   ''文字：文字送り－下方向、行送り－左方向
                             Case "2"
-                                G_KomaLayLine(2) = "右上から横組"   ''#1の鏡像   ''文字：文字送り－左方向、行送り－下方向
+                                G_KomaLayLine(CA_KmL_LayoutDir) = "右上から横組"   ''#1の鏡像   ''文字：文字送り－左方向、行送り－下方向
                             Case "3"
-                                G_KomaLayLine(2) = "右上から縦組"   ''#2の鏡像   ''文字：文字送り－下方向、行送り－右方向
+                                G_KomaLayLine(CA_KmL_LayoutDir) = "右上から縦組"   ''#2の鏡像   ''文字：文字送り－下方向、行送り－右方向
                             Case "4"
-                                G_KomaLayLine(2) = "左下から横組"   ''#1の上下逆   ''文字：文字送り－右方向、行送り－上方向
+                                G_KomaLayLine(CA_KmL_LayoutDir) = "左下から横組"   ''#1の上下逆   ''文字：文字送り－右方向、行送り－上方向
                             Case "5"
-                                G_KomaLayLine(2) = "左下から縦組"   ''#2の上下逆   ''文字：文字送り－上方向、行送り－左方向
+                                G_KomaLayLine(CA_KmL_LayoutDir) = "左下から縦組"   ''#2の上下逆   ''文字：文字送り－上方向、行送り－左方向
                             Case "6"
-                                G_KomaLayLine(2) = "右下から横組"   ''#1の左右逆   ''文字：文字送り－左方向、行送り－上方向
+                                G_KomaLayLine(CA_KmL_LayoutDir) = "右下から横組"   ''#1の左右逆   ''文字：文字送り－左方向、行送り－上方向
                             Case "7"
-                                G_KomaLayLine(2) = "右下から縦組"   ''#2の左右逆   ''文字：文字送り－上方向、行送り－右方向
+                                G_KomaLayLine(CA_KmL_LayoutDir) = "右下から縦組"   ''#2の左右逆   ''文字：文字送り－上方向、行送り－右方向
                         End Select
                         '------------------------------
                         '--- 頁数の変更
@@ -249,22 +249,22 @@ Partial Module Module1
                         ' the text goes to F_UpdateCurrPageNo along with the current page, and the
                         ' raw text is kept in slot 13.
                         If IsNumeric(w_EvResult) And Not IsNothing(w_EvResult) Then  '--- 1.2.0.0 ひとまず整数化だけする
-                            G_KomaLayLine(13) = "絶対頁"
+                            G_KomaLayLine(CA_KmL_KaiPage) = "絶対頁"
                             If w_EvResult < 1 Then '--- 0.6.0.3
                                 w_EvResult = 1
                             End If
                             G_CurrPageNo = Int(w_EvResult)
-                            G_KomaLayLine(3) = CStr(G_CurrPageNo)
+                            G_KomaLayLine(CA_KmL_PageNo) = CStr(G_CurrPageNo)
                         Else
                             G_CurrPageNo = F_UpdateCurrPageNo(w_Value, G_CurrPageNo)
-                            G_KomaLayLine(3) = G_CurrPageNo
-                            G_KomaLayLine(13) = w_Value '--- 頁位置指定パラメータ
+                            G_KomaLayLine(CA_KmL_PageNo) = G_CurrPageNo
+                            G_KomaLayLine(CA_KmL_KaiPage) = w_Value '--- 頁位置指定パラメータ
                         End If
 
                         '------------------------------
                         '--- コマ名
                     Case "コマ名"
-                        G_KomaLayLine(10) = w_Value
+                        G_KomaLayLine(CA_KmL_KomaName) = w_Value
                         ' コマ名 and Box名 send later untagged lines to box text, and the end tags
                         ' send them to body text. If several appear on one line, the last one
                         ' wins.
@@ -272,10 +272,10 @@ Partial Module Module1
                         '------------------------------
                         '--- コマ位置
                     Case "コマ位置"
-                        G_KomaLayLine(4) = w_Value
+                        G_KomaLayLine(CA_KmL_X) = w_Value
                         ' Setting a position always overwrites slot 5 with the marker text
                         ' "$未計算$", discarding whatever was stored there.
-                        G_KomaLayLine(5) = "$未計算$"
+                        G_KomaLayLine(CA_KmL_Y) = "$未計算$"
                         '------------------------------
                         '--- コマサイズＷ（コマ幅）
                     Case "コマサイズＷ", "コマ幅"
@@ -284,34 +284,34 @@ Partial Module Module1
                         ' reversed or equal range leaves slot 8 as it was. Three or more pieces
                         ' are treated like a single value.
                         w_KSize = Split(w_Value, "～")
-                        G_KomaLayLine(6) = F_MinMaxL(w_KSize(0), -2 * G_MaxPageW, 2 * G_MaxPageW)
+                        G_KomaLayLine(CA_KmL_W) = F_MinMaxL(w_KSize(0), -2 * G_MaxPageW, 2 * G_MaxPageW)
                         If UBound(w_KSize) = 1 Then
                             w_KMin = F_MinMaxL(w_KSize(0), -2 * G_MaxPageW, 2 * G_MaxPageW)
                             w_KMax = F_MinMaxL(w_KSize(1), -2 * G_MaxPageW, 2 * G_MaxPageW)
                             If IsNumeric(w_KMax) And Not IsNothing(w_KMax) And IsNumeric(w_KMin) And Not IsNothing(w_KMin) Then
                                 If w_KMax > w_KMin Then
-                                    G_KomaLayLine(8) = w_KMax - w_KMin
+                                    G_KomaLayLine(CA_KmL_VW) = w_KMax - w_KMin
                                 End If
                             End If
                         Else
-                            G_KomaLayLine(8) = 0
+                            G_KomaLayLine(CA_KmL_VW) = 0
                         End If
                         '------------------------------
                         '--- コマサイズＨ（コマ高）
                     Case "コマサイズＨ", "コマ高"
                         ' Same rules as the width, using slots 7 and 9 and the page height bound.
                         w_KSize = Split(w_Value, "～")
-                        G_KomaLayLine(7) = F_MinMaxL(w_KSize(0), -2 * G_MaxPageH, 2 * G_MaxPageH)
+                        G_KomaLayLine(CA_KmL_H) = F_MinMaxL(w_KSize(0), -2 * G_MaxPageH, 2 * G_MaxPageH)
                         If UBound(w_KSize) = 1 Then
                             w_KMin = F_MinMaxL(w_KSize(0), -2 * G_MaxPageH, 2 * G_MaxPageH)
                             w_KMax = F_MinMaxL(w_KSize(1), -2 * G_MaxPageH, 2 * G_MaxPageH)
                             If IsNumeric(w_KMax) And Not IsNothing(w_KMax) And IsNumeric(w_KMin) And Not IsNothing(w_KMin) Then
                                 If w_KMax > w_KMin Then
-                                    G_KomaLayLine(9) = w_KMax - w_KMin
+                                    G_KomaLayLine(CA_KmL_VH) = w_KMax - w_KMin
                                 End If
                             End If
                         Else
-                            G_KomaLayLine(9) = 0
+                            G_KomaLayLine(CA_KmL_VH) = 0
                         End If
                         '------------------------------
                         '--- 重ね置き     "許可"、で回り込み文字をＢＯＸに重ねず置く
@@ -319,22 +319,22 @@ Partial Module Module1
                         ' Only the exact text 許可 is stored. Any other value leaves the slot as it
                         ' was.
                         If w_Value = "許可" Then
-                            G_KomaLayLine(14) = w_Value
+                            G_KomaLayLine(CA_KmL_UpLayout) = w_Value
                         End If
 
                         '------------------------------
                         '--- 揃え
                     Case "揃え"
-                        G_KomaLayLine(11) = w_Value
+                        G_KomaLayLine(CA_Kml_Align) = w_Value
                         '------------------------------
                         '--- 改行
                     Case "改行"
                         If IsNumeric(w_EvResult) And Not IsNothing(w_EvResult) Then  '--- 1.2.0.0 ひとまず整数化だけする
                             ' A bare 改行 or a non-numeric value stores 1. Numeric values are
                             ' floored.
-                            G_KomaLayLine(12) = Int(w_EvResult)
+                            G_KomaLayLine(CA_KmL_LF_Suu) = Int(w_EvResult)
                         Else
-                            G_KomaLayLine(12) = 1
+                            G_KomaLayLine(CA_KmL_LF_Suu) = 1
                         End If
                         '------------------------------
                         '--- １コマ終了
@@ -348,14 +348,14 @@ Partial Module Module1
                         '--- 改行改頁・Box名指定　パラメータ。
                         '--- Box名
                     Case "Box名", "BOX名"
-                        G_BoxLayLine(3) = w_Value
+                        G_BoxLayLine(CA_BoxName) = w_Value
                         G_HonbunFlag = False         '【Box名】
                         '--- 画像名
                     Case "画像"
                         G_BoxLayLine(CA_BoxGazou) = w_Value
                         '--- BOXレイアウト番号
                     Case "タイプ"
-                        G_BoxLayLine(2) = w_Value
+                        G_BoxLayLine(CA_FigType) = w_Value
                         '------------------------------
                         '--- チェーン先Box名
                     Case "チェーン先Box名", "チェーン先BOX名"
@@ -374,9 +374,9 @@ Partial Module Module1
                         End If
                         Select Case w_Value
                             Case "2", "円", "楕円", "円/楕円", "円／楕円", "円・楕円" '--- 1.8.6.0
-                                G_BoxLayLine(4) = 2
+                                G_BoxLayLine(CA_FigShape) = 2
                             Case Else
-                                G_BoxLayLine(4) = 1
+                                G_BoxLayLine(CA_FigShape) = 1
                         End Select
 
                         '---------------
@@ -394,19 +394,19 @@ Partial Module Module1
                         '--- 罫線の種類、色、濃度、太さ、塗りつぶし色、スクリーン
                         '--- 罫線種名
                     Case "罫線種名"
-                        G_BoxLayLine(9) = w_Value
+                        G_BoxLayLine(CA_BoxLineID) = w_Value
                         '--- 罫線カラー名
                     Case "罫線カラー名"
-                        G_BoxLayLine(10) = w_Value
+                        G_BoxLayLine(CA_BoxLineColorID) = w_Value
                         '--- 罫線カラー濃度
                     Case "罫線カラー濃度"
                         F_StoreNumIntoBoxLL(11, F_MinMaxP(w_Value, 0, 100))
                         '--- 罫線太さ
                     Case "罫線太さ"
-                        G_BoxLayLine(12) = F_MinMaxL(w_Value, 0, 1000000)
+                        G_BoxLayLine(CA_BoxLineThick) = F_MinMaxL(w_Value, 0, 1000000)
                         '--- 塗り潰しカラー名称
                     Case "塗潰しカラー名称"
-                        G_BoxLayLine(13) = w_Value
+                        G_BoxLayLine(CA_BoxPaintColor) = w_Value
                         '--- 塗り潰しカラー濃度
                     Case "塗潰しカラー濃度"
                         F_StoreNumIntoBoxLL(14, F_MinMaxP(w_Value, 0, 100))
@@ -420,13 +420,13 @@ Partial Module Module1
                         End If
                         Select Case w_Value
                             Case "3", "外周"
-                                G_BoxLayLine(15) = 3
+                                G_BoxLayLine(CA_BoxAroundType) = 3
                             Case "2", "上下"
-                                G_BoxLayLine(15) = 2
+                                G_BoxLayLine(CA_BoxAroundType) = 2
                             Case "1", "四角"
-                                G_BoxLayLine(15) = 1
+                                G_BoxLayLine(CA_BoxAroundType) = 1
                             Case Else
-                                G_BoxLayLine(15) = 0
+                                G_BoxLayLine(CA_BoxAroundType) = 0
                         End Select
                         '--- 折り返し種類
                     Case "折り返し種類"
@@ -437,11 +437,11 @@ Partial Module Module1
                         End If
                         Select Case w_Value
                             Case "2", "右側"
-                                G_BoxLayLine(16) = 2
+                                G_BoxLayLine(CA_BoxTurnType) = 2
                             Case "1", "左側"
-                                G_BoxLayLine(16) = 1
+                                G_BoxLayLine(CA_BoxTurnType) = 1
                             Case Else
-                                G_BoxLayLine(16) = 0
+                                G_BoxLayLine(CA_BoxTurnType) = 0
                         End Select
 
                         '--- 外周アキ（外周上アキ、外周下アキ、外周左アキ、外周右アキ）
@@ -470,7 +470,7 @@ Partial Module Module1
                         '--- 回転
                     Case "回転角度"
                         '--- テキストボックス
-                        If G_BoxLayTb(2, G_BoxLayTbCnt) = "テキスト" Then
+                        If G_BoxLayTb(CA_FigType, G_BoxLayTbCnt) = "テキスト" Then
                             '--- 1.7.0.2 追加
                             w_Value = myEval(w_Value)
                             ' Only boxes whose type in G_BoxLayTb is テキスト are limited to right
