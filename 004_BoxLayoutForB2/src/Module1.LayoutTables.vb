@@ -87,7 +87,7 @@ Partial Module Module1
                         ' Rows 0..66 must match the copy loop below, so G_BoxInfo needs at least
                         ' 67 rows.
                         ReDim Preserve G_BoxLayTb(CA_BoxTSize, I_BoxLayTbCnt) ' 広げたスペースに
-                        For LoopCnt3 = 0 To 66
+                        For LoopCnt3 = 0 To CA_BoxTSize
                             G_BoxLayTb(LoopCnt3, I_BoxLayTbCnt) = G_BoxInfo(LoopCnt3, LoopCnt2)
                         Next
 
@@ -244,7 +244,7 @@ Partial Module Module1
         End If
 
         'コマ大によって、入力されていればそれ以前の中小の値でも上書き
-        For loopCnt = 0 To 16
+        For loopCnt = 0 To CA_KmL_Size
             If IsDBNull(G_KomaLayLine(loopCnt)) = True Then
             Else
                 If IsNothing(G_KomaLayLine(loopCnt)) = True Then
@@ -273,7 +273,7 @@ Partial Module Module1
 
         '位置・大きさ情報を配置シートから更新
         '配置シートB5に入力されている文字があれば上書き
-        For loopCnt = 0 To 66
+        For loopCnt = 0 To CA_BoxTSize
             If IsDBNull(G_BoxLayLine(loopCnt)) = True Then
             Else
                 If IsNothing(G_BoxLayLine(loopCnt)) = True Then

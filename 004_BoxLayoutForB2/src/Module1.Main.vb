@@ -34,76 +34,76 @@ Partial Module Module1
         Dim area_serial, RecordX, RecordY, Yoko_Komi, MumBoxNo, KidBoxNo, JyoukyouNO, DelResult As Object
 
         '-- Boxタイプのテーブルへ突っ込み--
-        BoxTypeTb(CA_BoxPgTNo) = 1
-        BoxTypeTb(CA_BoxKomaTNo) = 1
-        BoxTypeTb(CA_FigShape) = 1
-        BoxTypeTb(CA_BoxLineColorShade) = 1
-        BoxTypeTb(CA_BoxPaintColorShade) = 1
-        BoxTypeTb(CA_BoxAroundType) = 1
-        BoxTypeTb(CA_BoxTurnType) = 1
-        BoxTypeTb(CA_BoxFigRotate) = 1
-        BoxTypeTb(CA_BoxDanNum) = 1
-        BoxTypeTb(CA_BoxRateW) = 1
-        BoxTypeTb(CA_BoxRateH) = 1
-        BoxTypeTb(CA_BoxRotateImage) = 1
-        BoxTypeTb(CA_BoxFitCenter) = 1
-        BoxTypeTb(CA_BoxMumNo) = 1
-        BoxTypeTb(CA_BoxKidNo) = 1
-        BoxTypeTb(CA_DocuAreaNo) = 1
-        BoxTypeTb(CA_PageAreaNo) = 1
+        BoxTypeTb(CA_BoxPgTNo) = C_Int
+        BoxTypeTb(CA_BoxKomaTNo) = C_Int
+        BoxTypeTb(CA_FigShape) = C_Int
+        BoxTypeTb(CA_BoxLineColorShade) = C_Int
+        BoxTypeTb(CA_BoxPaintColorShade) = C_Int
+        BoxTypeTb(CA_BoxAroundType) = C_Int
+        BoxTypeTb(CA_BoxTurnType) = C_Int
+        BoxTypeTb(CA_BoxFigRotate) = C_Int
+        BoxTypeTb(CA_BoxDanNum) = C_Int
+        BoxTypeTb(CA_BoxRateW) = C_Int
+        BoxTypeTb(CA_BoxRateH) = C_Int
+        BoxTypeTb(CA_BoxRotateImage) = C_Int
+        BoxTypeTb(CA_BoxFitCenter) = C_Int
+        BoxTypeTb(CA_BoxMumNo) = C_Int
+        BoxTypeTb(CA_BoxKidNo) = C_Int
+        BoxTypeTb(CA_DocuAreaNo) = C_Int
+        BoxTypeTb(CA_PageAreaNo) = C_Int
 
-        BoxTypeTb(CA_BoxOffX) = 2
-        BoxTypeTb(CA_BoxOffY) = 2
-        BoxTypeTb(CA_BoxWidth) = 2
-        BoxTypeTb(CA_BoxHeight) = 2
-        BoxTypeTb(CA_BoxOffX_old) = 2
-        BoxTypeTb(CA_BoxOffY_old) = 2
-        BoxTypeTb(CA_BoxWidth_old) = 2
-        BoxTypeTb(CA_BoxHeight_old) = 2
-        BoxTypeTb(CA_BoxLineThick) = 2
-        BoxTypeTb(CA_BoxAkiOutTop) = 2
-        BoxTypeTb(CA_BoxAkiOutBottom) = 2
-        BoxTypeTb(CA_BoxAkiOutLeft) = 2
-        BoxTypeTb(CA_BoxAkiOutRight) = 2
-        BoxTypeTb(CA_BoxTopLeftR) = 2
-        BoxTypeTb(CA_BoxTopRightR) = 2
-        BoxTypeTb(CA_BoxBottomRightR) = 2
-        BoxTypeTb(CA_BoxBottomLeftR) = 2
-        BoxTypeTb(CA_BoxSizeW) = 2
-        BoxTypeTb(CA_BoxSizeH) = 2
-        BoxTypeTb(CA_BoxLineVal) = 2
-        BoxTypeTb(CA_BoxTopMargin) = 2
-        BoxTypeTb(CA_BoxBottomMargin) = 2
-        BoxTypeTb(CA_BoxLeftMargin) = 2
-        BoxTypeTb(CA_BoxRightMargin) = 2
-        BoxTypeTb(CA_BoxDanVal) = 2
-        BoxTypeTb(CA_BoxOffsetW) = 2
-        BoxTypeTb(CA_BoxOffsetH) = 2
-        BoxTypeTb(CA_BoxJustH) = 2
-        BoxTypeTb(CA_BoxJustV) = 2
+        BoxTypeTb(CA_BoxOffX) = C_Lng
+        BoxTypeTb(CA_BoxOffY) = C_Lng
+        BoxTypeTb(CA_BoxWidth) = C_Lng
+        BoxTypeTb(CA_BoxHeight) = C_Lng
+        BoxTypeTb(CA_BoxOffX_old) = C_Lng
+        BoxTypeTb(CA_BoxOffY_old) = C_Lng
+        BoxTypeTb(CA_BoxWidth_old) = C_Lng
+        BoxTypeTb(CA_BoxHeight_old) = C_Lng
+        BoxTypeTb(CA_BoxLineThick) = C_Lng
+        BoxTypeTb(CA_BoxAkiOutTop) = C_Lng
+        BoxTypeTb(CA_BoxAkiOutBottom) = C_Lng
+        BoxTypeTb(CA_BoxAkiOutLeft) = C_Lng
+        BoxTypeTb(CA_BoxAkiOutRight) = C_Lng
+        BoxTypeTb(CA_BoxTopLeftR) = C_Lng
+        BoxTypeTb(CA_BoxTopRightR) = C_Lng
+        BoxTypeTb(CA_BoxBottomRightR) = C_Lng
+        BoxTypeTb(CA_BoxBottomLeftR) = C_Lng
+        BoxTypeTb(CA_BoxSizeW) = C_Lng
+        BoxTypeTb(CA_BoxSizeH) = C_Lng
+        BoxTypeTb(CA_BoxLineVal) = C_Lng
+        BoxTypeTb(CA_BoxTopMargin) = C_Lng
+        BoxTypeTb(CA_BoxBottomMargin) = C_Lng
+        BoxTypeTb(CA_BoxLeftMargin) = C_Lng
+        BoxTypeTb(CA_BoxRightMargin) = C_Lng
+        BoxTypeTb(CA_BoxDanVal) = C_Lng
+        BoxTypeTb(CA_BoxOffsetW) = C_Lng
+        BoxTypeTb(CA_BoxOffsetH) = C_Lng
+        BoxTypeTb(CA_BoxJustH) = C_Lng
+        BoxTypeTb(CA_BoxJustV) = C_Lng
 
-        ' Later assignments overwrite earlier ones, so if a CA_ constant equals one of the literal
-        ' indexes, the group assigned last decides its type.
-        BoxTypeTb(CA_FigType) = 0
-        BoxTypeTb(CA_BoxName) = 0
-        BoxTypeTb(CA_BoxFigID) = 0
-        BoxTypeTb(CA_BoxFigName) = 0
-        BoxTypeTb(CA_BoxLineID) = 0
-        BoxTypeTb(CA_BoxLineColorID) = 0
-        BoxTypeTb(CA_BoxPaintColor) = 0
-        BoxTypeTb(CA_BoxFontName) = 0
-        BoxTypeTb(CA_BoxCompDir) = 0
-        BoxTypeTb(CA_BoxKumiMode) = 0
-        BoxTypeTb(CA_BoxText) = 0
-        BoxTypeTb(CA_BoxFitW) = 0
-        BoxTypeTb(CA_BoxFitH) = 0
-        BoxTypeTb(CA_BoxFlipH) = 0
-        BoxTypeTb(CA_BoxFlipV) = 0
-        BoxTypeTb(CA_BoxSameRate) = 0
-        BoxTypeTb(CA_BoxGazou) = 0
-        BoxTypeTb(CA_BoxTopLeft) = 0
-        BoxTypeTb(CA_BoxChain) = 0
-        BoxTypeTb(CA_BoxChainKey) = 0
+        ' Later assignments overwrite earlier ones, so a field named in two groups takes the
+        ' type assigned last.
+        BoxTypeTb(CA_FigType) = C_Moj
+        BoxTypeTb(CA_BoxName) = C_Moj
+        BoxTypeTb(CA_BoxFigID) = C_Moj
+        BoxTypeTb(CA_BoxFigName) = C_Moj
+        BoxTypeTb(CA_BoxLineID) = C_Moj
+        BoxTypeTb(CA_BoxLineColorID) = C_Moj
+        BoxTypeTb(CA_BoxPaintColor) = C_Moj
+        BoxTypeTb(CA_BoxFontName) = C_Moj
+        BoxTypeTb(CA_BoxCompDir) = C_Moj
+        BoxTypeTb(CA_BoxKumiMode) = C_Moj
+        BoxTypeTb(CA_BoxText) = C_Moj
+        BoxTypeTb(CA_BoxFitW) = C_Moj
+        BoxTypeTb(CA_BoxFitH) = C_Moj
+        BoxTypeTb(CA_BoxFlipH) = C_Moj
+        BoxTypeTb(CA_BoxFlipV) = C_Moj
+        BoxTypeTb(CA_BoxSameRate) = C_Moj
+        BoxTypeTb(CA_BoxGazou) = C_Moj
+        BoxTypeTb(CA_BoxTopLeft) = C_Moj
+        BoxTypeTb(CA_BoxChain) = C_Moj
+        BoxTypeTb(CA_BoxChainKey) = C_Moj
 
         WshShell = CreateObject("WScript.Shell")
         G_fso = CreateObject("Scripting.FileSystemObject")
@@ -734,7 +734,7 @@ Partial Module Module1
             "版面サイズ横" & vbTab & "版面サイズ縦" & vbTab & "格子サイズ横" & vbTab & "格子サイズ縦" & vbTab & "格子数横" & vbTab & "格子数縦" & vbTab & "積木方向")
         For i = 0 To UBound(G_PageInfo, 2)
             G_WorkF.Write(i)
-            For j = 0 To 11
+            For j = 0 To CA_PgTSize
                 G_WorkF.Write(vbTab)
                 G_WorkF.Write(G_PageInfo(j, i))
             Next
@@ -747,7 +747,7 @@ Partial Module Module1
         G_WorkF.WriteLine("No." & vbTab & "頁情報番号" & vbTab & "コマ名" & vbTab & "コマ幅" & vbTab & "コマ高")
         For i = 0 To UBound(G_KomaInfo, 2)
             G_WorkF.Write(i)
-            For j = 0 To 3
+            For j = 0 To CA_KomTSize
                 G_WorkF.Write(vbTab)
                 G_WorkF.Write(G_KomaInfo(j, i))
             Next
@@ -770,7 +770,7 @@ Partial Module Module1
 
         For i = 0 To UBound(G_BoxInfo, 2)
             G_WorkF.Write(i)
-            For j = 0 To 66
+            For j = 0 To CA_BoxTSize
                 G_WorkF.Write(vbTab)
                 G_WorkF.Write(G_BoxInfo(j, i))
             Next
@@ -783,7 +783,7 @@ Partial Module Module1
             "コマ名" & vbTab & "揃え" & vbTab & "改行" & vbTab & "改頁" & vbTab & "重ね置き" & vbTab & "頁情報番号" & vbTab & "配置状況")
         For i = 0 To UBound(G_KomaLayTb, 2)
             G_WorkF.Write(i)
-            For j = 0 To 16
+            For j = 0 To CA_KmL_Size
                 G_WorkF.Write(vbTab)
                 G_WorkF.Write(G_KomaLayTb(j, i))
             Next
@@ -807,7 +807,7 @@ Partial Module Module1
 
         For i = 0 To UBound(G_BoxLayTb, 2)
             G_WorkF.Write(i)
-            For j = 0 To 66
+            For j = 0 To CA_BoxTSize
                 G_WorkF.Write(vbTab)
                 G_WorkF.Write(G_BoxLayTb(j, i))
             Next
@@ -819,7 +819,7 @@ Partial Module Module1
         G_WorkF.WriteLine("No." & vbTab & "マスター名" & vbTab & "セクション名" & vbTab & "Y_Start" & vbTab & "Y_End" & vbTab & "X_Start" & vbTab & "X_End")
         For i = 0 To UBound(G_PageInfoTbl, 2)
             G_WorkF.Write(i)
-            For j = 0 To 5
+            For j = 0 To CA_STblSize
                 G_WorkF.Write(vbTab)
                 G_WorkF.Write(G_PageInfoTbl(j, i))
             Next

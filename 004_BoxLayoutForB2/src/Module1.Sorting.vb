@@ -59,7 +59,7 @@ Partial Module Module1
             ' Record layout is key, tab, then columns 0 to 66, so column j comes back at piece
             ' j+1.
             MySortRec(i) = G_BoxLayTb(CA_BoxChainKey, i)
-            For j = 0 To 66
+            For j = 0 To CA_BoxTSize
                 MySortRec(i) = MySortRec(i) & vbTab & G_BoxLayTb(j, i)
             Next
         Next
@@ -68,23 +68,23 @@ Partial Module Module1
         QSort(MySortRec, 1, w_Cnt)
         For i = 1 To w_Cnt
             w_piece = Split(MySortRec(i), vbTab)
-            For j = 0 To 66
+            For j = 0 To CA_BoxTSize
                 w_Line = w_piece(j + 1)
                 ' Empty fields become 0 for Integer and Long columns.
                 If w_Line = "" Then
                     Select Case BoxTypeTb(j)
-                        Case 1  'Integer
+                        Case C_Int
                             G_BoxLayTb(j, i) = 0
-                        Case 2  'Long
+                        Case C_Lng
                             G_BoxLayTb(j, i) = 0&
                         Case Else   'string
                             G_BoxLayTb(j, i) = w_Line
                     End Select
                 Else
                     Select Case BoxTypeTb(j)
-                        Case 1  'Integer
+                        Case C_Int
                             G_BoxLayTb(j, i) = CInt(w_Line * 1)
-                        Case 2  'Long
+                        Case C_Lng
                             G_BoxLayTb(j, i) = CLng(w_Line * 1)
                         Case Else   'string
                             G_BoxLayTb(j, i) = w_Line
@@ -117,7 +117,7 @@ Partial Module Module1
             ' The sort key is the number padded to 4 digits, then the name, e.g. 7 gives "0007".
             MySortRec(i) = Right("0000" & G_BoxInfo(CA_BoxKomaTNo, i), 4) & vbTab     'ソートキー
             MySortRec(i) = MySortRec(i) & G_BoxInfo(CA_BoxName, i)
-            For j = 0 To 66
+            For j = 0 To CA_BoxTSize
                 MySortRec(i) = MySortRec(i) & vbTab & G_BoxInfo(j, i)
             Next
         Next
@@ -126,23 +126,23 @@ Partial Module Module1
 
         For i = 1 To w_Cnt
             w_piece = Split(MySortRec(i), vbTab)
-            For j = 0 To 66
+            For j = 0 To CA_BoxTSize
                 ' The key takes two pieces, so column j is at piece j+2.
                 w_Line = w_piece(j + 2)
                 If w_Line = "" Then
                     Select Case BoxTypeTb(j)
-                        Case 1  'Integer
+                        Case C_Int
                             G_BoxInfo(j, i) = 0
-                        Case 2  'Long
+                        Case C_Lng
                             G_BoxInfo(j, i) = 0&
                         Case Else   'string
                             G_BoxInfo(j, i) = w_Line
                     End Select
                 Else
                     Select Case BoxTypeTb(j)
-                        Case 1  'Integer
+                        Case C_Int
                             G_BoxInfo(j, i) = CInt(w_Line * 1)
-                        Case 2  'Long
+                        Case C_Lng
                             G_BoxInfo(j, i) = CLng(w_Line * 1)
                         Case Else   'string
                             G_BoxInfo(j, i) = w_Line
